@@ -7,7 +7,7 @@ Public Class Status
     Public Shared Function ListData() As DataTable
         ServerDefault()
         Using sqlCon As SqlClient.SqlConnection = SQL.OpenConnection
-            Return DL.Status.ListData(sqlCon)
+            Return DL.Status.ListData(sqlCon, Nothing)
         End Using
     End Function
     ''' <summary>
@@ -21,14 +21,14 @@ Public Class Status
                 If bolNew = True Then
                     ' The fetched ID is written into clsData before any check, so it stays there
                     ' even if error 515 follows.
-                    clsData.ID = DL.Status.GetMaxID(sqlCon)
+                    clsData.ID = DL.Status.GetMaxID(sqlCon, Nothing)
                     ' Error 515 aborts here, and DL.Status.SaveData never runs.
-                    If DL.Status.DataExists(sqlCon, clsData.ID) = True Then Err.Raise(515, "", "ID sudah ada sebelumnya")
+                    If DL.Status.DataExists(sqlCon, Nothing, clsData.ID) = True Then Err.Raise(515, "", "ID sudah ada sebelumnya")
                 Else
                     ' An edit is refused once IsDeleted reports the record deleted.
-                    If DL.Status.IsDeleted(sqlCon, clsData.ID) = True Then Err.Raise(515, "", "Data tidak diedit. Data telah dihapus sebelumnya")
+                    If DL.Status.IsDeleted(sqlCon, Nothing, clsData.ID) = True Then Err.Raise(515, "", "Data tidak diedit. Data telah dihapus sebelumnya")
                 End If
-                DL.Status.SaveData(sqlCon, bolNew, clsData)
+                DL.Status.SaveData(sqlCon, Nothing, bolNew, clsData)
             Catch ex As Exception
                 Throw ex
             End Try
@@ -38,7 +38,7 @@ Public Class Status
     Public Shared Function GetDetail(intID As Integer) As VO.Status
         ServerDefault()
         Using sqlCon As SqlClient.SqlConnection = SQL.OpenConnection
-            Return DL.Status.GetDetail(sqlCon, intID)
+            Return DL.Status.GetDetail(sqlCon, Nothing, intID)
         End Using
     End Function
     Public Shared Sub DeleteData(intID As Integer)
@@ -47,10 +47,10 @@ Public Class Status
             Try
                 ' A record that is already deleted raises error 515 instead of being deleted
                 ' again.
-                If DL.Status.IsDeleted(sqlCon, intID) = True Then
+                If DL.Status.IsDeleted(sqlCon, Nothing, intID) = True Then
                     Err.Raise(515, "", "Data tidak dapat dihapus. Dikarenakan data telah tidak aktif")
                 Else
-                    DL.Status.DeleteData(sqlCon, intID)
+                    DL.Status.DeleteData(sqlCon, Nothing, intID)
                 End If
             Catch ex As Exception
                 Throw ex

@@ -7,13 +7,13 @@ Public Class UOM
     Public Shared Function ListData() As DataTable
         ServerDefault()
         Using sqlCon As SqlClient.SqlConnection = SQL.OpenConnection
-            Return DL.UOM.ListData(sqlCon)
+            Return DL.UOM.ListData(sqlCon, Nothing)
         End Using
     End Function
     Public Shared Function ListDataForCombo() As DataTable
         ServerDefault()
         Using sqlCon As SqlClient.SqlConnection = SQL.OpenConnection
-            Return DL.UOM.ListDataForCombo(sqlCon)
+            Return DL.UOM.ListDataForCombo(sqlCon, Nothing)
         End Using
     End Function
     ''' <summary>
@@ -26,12 +26,12 @@ Public Class UOM
         Using sqlCon As SqlClient.SqlConnection = SQL.OpenConnection
             Try
                 If bolNew = True Then
-                    clsData.ID = DL.UOM.GetMaxID(sqlCon)
+                    clsData.ID = DL.UOM.GetMaxID(sqlCon, Nothing)
                     ' If the fetched ID already exists, error 515 is raised and DL.UOM.SaveData is
                     ' skipped.
-                    If DL.UOM.DataExists(sqlCon, clsData.ID) = True Then Err.Raise(515, "", "ID sudah ada sebelumnya")
+                    If DL.UOM.DataExists(sqlCon, Nothing, clsData.ID) = True Then Err.Raise(515, "", "ID sudah ada sebelumnya")
                 End If
-                DL.UOM.SaveData(sqlCon, bolNew, clsData)
+                DL.UOM.SaveData(sqlCon, Nothing, bolNew, clsData)
             Catch ex As Exception
                 Throw ex
             End Try
@@ -41,7 +41,7 @@ Public Class UOM
     Public Shared Function GetDetail(intID As Integer) As VO.UOM
         ServerDefault()
         Using sqlCon As SqlClient.SqlConnection = SQL.OpenConnection
-            Return DL.UOM.GetDetail(sqlCon, intID)
+            Return DL.UOM.GetDetail(sqlCon, Nothing, intID)
         End Using
     End Function
     Public Shared Sub DeleteData(intID As Integer)
@@ -50,10 +50,10 @@ Public Class UOM
             Try
                 ' Deletion is refused with error 515 only when GetStatusID returns 2. Any other
                 ' value goes on to DeleteData.
-                If DL.UOM.GetStatusID(sqlCon, intID) = 2 Then
+                If DL.UOM.GetStatusID(sqlCon, Nothing, intID) = 2 Then
                     Err.Raise(515, "", "Data tidak dapat dihapus. Dikarenakan data telah tidak aktif")
                 Else
-                    DL.UOM.DeleteData(sqlCon, intID)
+                    DL.UOM.DeleteData(sqlCon, Nothing, intID)
                 End If
             Catch ex As Exception
                 Throw ex

@@ -1,0 +1,37 @@
+''' <summary>
+''' A fresh database in its own temporary folder, made as the desktop program makes it. The
+''' library's server settings are Shared, so test classes run one at a time and each test points
+''' them at its class's database again.
+''' </summary>
+Public Class Database
+    Implements IDisposable
+
+    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "erpslib-tests", Guid.NewGuid().ToString("N"))
+
+    Public Sub New()
+        Use()
+        Execute(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Database", "Schema.sql")))
+    End Sub
+
+    Public Sub Use()
+        ERPSLib.VO.DefaultServer.Server = Folder
+        ERPSLib.VO.DefaultServer.Database = "ERPS"
+        ERPSLib.UI.usUserApp.UserID = "TESTER"
+        ERPSLib.UI.usUserApp.CompanyID = 2
+        ERPSLib.UI.usUserApp.ProgramID = 1
+    End Sub
+
+    Public Sub Execute(strSQL As String)
+        ERPSLib.BL.Server.ServerDefault()
+        Using sqlCon As SqlConnection = ERPSLib.DL.SQL.OpenConnection()
+            Call New SqlCommand(strSQL, sqlCon).ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            Directory.Delete(Folder, True)
+        Catch ex As IOException
+        End Try
+    End Sub
+End Class
