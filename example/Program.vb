@@ -13,6 +13,7 @@ Module Program
             Dim cmd As New SqlCommand(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Database", "Schema.sql")), sqlCon)
             cmd.ExecuteNonQuery()
         End Using
+        ERPSLib.BL.Migration.Migrate()
 
         For Each strCode In {"KG", "TON"}
             Dim clsUOM As New ERPSLib.VO.UOM With {.Code = strCode, .Name = If(strCode = "KG", "KILOGRAM", "METRIC TON"), .StatusID = ERPSLib.VO.Status.Values.Active, .LogBy = ERPSLib.UI.usUserApp.UserID}

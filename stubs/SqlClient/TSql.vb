@@ -5,7 +5,8 @@
 ' - SELECT TOP n becomes LIMIT n at the end of that SELECT; Alias=expression in a select list becomes
 '   expression AS Alias; DELETE tbl becomes DELETE FROM tbl;
 ' - GETDATE(), ISNULL, LEFT, RIGHT and CONVERT(DATE, x) become SQLite calls that give the same value;
-' - text columns of a CREATE TABLE or ALTER TABLE ADD compare without case (COLLATE NOCASE);
+' - text columns of a CREATE TABLE or ALTER TABLE ADD compare without case (COLLATE NOCASE), and
+'   VARCHAR(MAX) is a plain VARCHAR;
 ' - SQLite refuses a non-constant default in ALTER TABLE ADD, so there GETDATE() is written as the
 '   time of the ALTER, a constant.
 ' Dates are text yyyy-MM-dd HH:mm:ss.fff, so that text comparison orders them.
@@ -67,7 +68,8 @@ Namespace System.Data.SqlClient
             Dim lstOut As New List(Of String)
             For Each st In SplitStatements(s)
                 If Regex.IsMatch(st, "^\s*(CREATE|ALTER)\s+TABLE\b", Opt) Then
-                    st = Regex.Replace(st, "\b(n?varchar|n?char|n?text)\b(\s*\(\s*(\d+|max)\s*\))?", "$0 COLLATE NOCASE", Opt)
+                    st = Regex.Replace(st, "\b(n?varchar|n?char|n?text)\b(\s*\(\s*\d+\s*\))?", "$0 COLLATE NOCASE", Opt)
+                    st = Regex.Replace(st, "\(\s*MAX\s*\)", "", Opt)
                 End If
                 If Regex.IsMatch(st, "^\s*ALTER\s+TABLE\b", Opt) Then
                     st = Regex.Replace(st, "\bGETDATE\s*\(\s*\)", "'" & FormatDate(Date.Now) & "'", Opt)

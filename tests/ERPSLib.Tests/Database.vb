@@ -1,5 +1,5 @@
 ''' <summary>
-''' A fresh database in its own temporary folder, made as the desktop program makes it. The
+''' A fresh database in its own temporary folder, made as the desktop program makes it: the schema, then the migrations. The
 ''' library's server settings are Shared, so test classes run one at a time and each test points
 ''' them at its class's database again.
 ''' </summary>
@@ -9,8 +9,13 @@ Public Class Database
     Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "erpslib-tests", Guid.NewGuid().ToString("N"))
 
     Public Sub New()
+        Me.New(True)
+    End Sub
+
+    Friend Sub New(bolMigrate As Boolean)
         Use()
         Execute(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Database", "Schema.sql")))
+        If bolMigrate Then ERPSLib.BL.Migration.Migrate()
     End Sub
 
     Public Sub Use()
@@ -27,6 +32,13 @@ Public Class Database
             Call New SqlCommand(strSQL, sqlCon).ExecuteNonQuery()
         End Using
     End Sub
+
+    Public Function Scalar(strSQL As String) As Object
+        ERPSLib.BL.Server.ServerDefault()
+        Using sqlCon As SqlConnection = ERPSLib.DL.SQL.OpenConnection()
+            Return New SqlCommand(strSQL, sqlCon).ExecuteScalar()
+        End Using
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
