@@ -39,8 +39,8 @@ Namespace BL
                     If bolNew Then
                         clsData.ID = DL.PaymentReferences.GetMaxID(sqlcon, sqlTrans)
                     End If
-                    ' Error 515 stops the save when the ID already exists.
-                    If DL.PaymentReferences.DataExists(sqlcon, sqlTrans, clsData.ID) Then Err.Raise(515, , "ID yang diinput sudah ada")
+                    ' Error 515 stops a new save when the ID already exists.
+                    If bolNew AndAlso DL.PaymentReferences.DataExists(sqlcon, sqlTrans, clsData.ID) Then Err.Raise(515, , "ID yang diinput sudah ada")
                     ERPSLib.DL.PaymentReferences.SaveData(sqlcon, sqlTrans, bolNew, clsData)
                     sqlTrans.Commit()
                 Catch ex As Exception
@@ -66,9 +66,9 @@ Namespace BL
                 Dim sqlTrans As SqlTransaction = sqlcon.BeginTransaction()
                 Try
                     ' A record with status 2 is refused with error 515.
-                    If DL.PaymentReferences.GetStatusID(sqlcon, Nothing, intID) = 2 Then Err.Raise(515, , "Data tidak dapat dihapus. Dikarenakan data telah tidak aktif")
+                    If DL.PaymentReferences.GetStatusID(sqlcon, sqlTrans, intID) = 2 Then Err.Raise(515, , "Data tidak dapat dihapus. Dikarenakan data telah tidak aktif")
 
-                    ERPSLib.DL.PaymentReferences.DeleteData(sqlcon, Nothing, intID)
+                    ERPSLib.DL.PaymentReferences.DeleteData(sqlcon, sqlTrans, intID)
                     sqlTrans.Commit()
                 Catch ex As Exception
                     sqlTrans.Rollback()

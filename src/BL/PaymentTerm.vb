@@ -39,8 +39,8 @@ Namespace BL
                     If bolNew Then
                         clsData.ID = DL.PaymentTerm.GetMaxID(sqlcon, sqlTrans)
                     End If
-                    ' Error 515 stops the save when the ID is already present.
-                    If DL.PaymentTerm.DataExists(sqlcon, sqlTrans, clsData.ID) Then Err.Raise(515, , "ID yang diinput sudah ada")
+                    ' Error 515 stops a new save when the ID is already present.
+                    If bolNew AndAlso DL.PaymentTerm.DataExists(sqlcon, sqlTrans, clsData.ID) Then Err.Raise(515, , "ID yang diinput sudah ada")
                     ERPSLib.DL.PaymentTerm.SaveData(sqlcon, sqlTrans, bolNew, clsData)
                     sqlTrans.Commit()
                 Catch ex As Exception
@@ -66,8 +66,8 @@ Namespace BL
                 Dim sqlTrans As SqlTransaction = sqlcon.BeginTransaction
                 Try
                     ' A record with status 2 is refused with error 515 before any delete runs.
-                    If DL.PaymentTerm.GetStatusID(sqlcon, Nothing, intID) = 2 Then Err.Raise(515, , "Data tidak dapat dihapus. Dikarenakan data telah tidak aktif")
-                    ERPSLib.DL.PaymentTerm.DeleteData(sqlcon, Nothing, intID)
+                    If DL.PaymentTerm.GetStatusID(sqlcon, sqlTrans, intID) = 2 Then Err.Raise(515, , "Data tidak dapat dihapus. Dikarenakan data telah tidak aktif")
+                    ERPSLib.DL.PaymentTerm.DeleteData(sqlcon, sqlTrans, intID)
                     sqlTrans.Commit()
                 Catch ex As Exception
                     sqlTrans.Rollback()

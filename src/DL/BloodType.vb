@@ -20,7 +20,7 @@ Public Class BloodType
                             ""
         End With
 
-        sqlDT = ERPSLib.SQL.QueryDataTable(sqlcmd, sqlTrans, 300)
+        sqlDT = SQL.QueryDataTable(sqlcmd, sqlTrans, 300)
         Return sqlDT
 
     End Function
@@ -44,7 +44,7 @@ Public Class BloodType
             .Parameters.Add("@StatusID", SqlDbType.Int).Value = ERPSLib.VO.Status.Values.Active
         End With
 
-        sqlDT = ERPSLib.SQL.QueryDataTable(sqlcmd, sqlTrans, 300)
+        sqlDT = SQL.QueryDataTable(sqlcmd, sqlTrans, 300)
         Return sqlDT
 
     End Function
@@ -94,7 +94,7 @@ Public Class BloodType
         End With
 
         Try
-            ERPSLib.SQL.ExecuteNonQuery(cmd, sqlTrans)
+            SQL.ExecuteNonQuery(cmd, sqlTrans)
         Catch ex As SqlException
             Throw ex
         End Try
@@ -123,7 +123,7 @@ Public Class BloodType
                 .Parameters.Add("@ID", SqlDbType.Int).Value = intID
             End With
 
-            dr = ERPSLib.SQL.ExecuteReader(sqlCon, cmd, 300)
+            dr = SQL.ExecuteReader(sqlCon, cmd, 300)
 
             With dr
                 If .HasRows Then
@@ -175,7 +175,7 @@ Public Class BloodType
         End With
 
         Try
-            ERPSLib.SQL.ExecuteNonQuery(cmd, sqlTrans)
+            SQL.ExecuteNonQuery(cmd, sqlTrans)
 
         Catch ex As SqlException
             Throw ex
@@ -203,7 +203,7 @@ Public Class BloodType
                                 ""
             End With
 
-            dr = ERPSLib.SQL.ExecuteReader(sqlCon, cmd, 300)
+            dr = SQL.ExecuteReader(sqlCon, cmd, 300)
 
             With dr
                 ' An aggregate without GROUP BY always yields exactly one row, so this branch runs
@@ -248,7 +248,7 @@ Public Class BloodType
                 .Parameters.Add("@ID", SqlDbType.Int).Value = intID
             End With
 
-            dr = ERPSLib.SQL.ExecuteReader(sqlCon, cmd, 300)
+            dr = SQL.ExecuteReader(sqlCon, cmd, 300)
 
             With dr
                 If .HasRows Then
@@ -292,7 +292,7 @@ Public Class BloodType
                 .Parameters.Add("@ID", SqlDbType.VarChar, 20).Value = intID
             End With
 
-            dr = ERPSLib.SQL.ExecuteReader(sqlCon, cmd, 300)
+            dr = SQL.ExecuteReader(sqlCon, cmd, 300)
 
             With dr
                 If .HasRows = True Then
@@ -335,7 +335,7 @@ Public Class BloodType
                             ""
         End With
 
-        sqlDT = ERPSLib.SQL.QueryDataTable(sqlcmd, sqlTrans, 300)
+        sqlDT = SQL.QueryDataTable(sqlcmd, sqlTrans, 300)
         Return sqlDT
 
     End Function
@@ -386,7 +386,7 @@ Public Class BloodType
         End With
 
         Try
-            ERPSLib.SQL.ExecuteNonQuery(cmd, sqlTrans)
+            SQL.ExecuteNonQuery(cmd, sqlTrans)
         Catch ex As SqlException
             Throw ex
         End Try
@@ -409,7 +409,7 @@ Public Class BloodType
         End With
 
         Try
-            ERPSLib.SQL.ExecuteNonQuery(cmd, sqlTrans)
+            SQL.ExecuteNonQuery(cmd, sqlTrans)
 
         Catch ex As SqlException
             Throw ex

@@ -44,7 +44,7 @@ Namespace DL
                                "	A.ID, A.Name " & vbCrLf &
                                "FROM mstEmployeeClass A" & vbCrLf &
                                "WHERE A.StatusID=@StatusID " & vbCrLf
-                .Parameters.Add("@StatusID", SqlDbType.Int).Value = Status.Values.Active
+                .Parameters.Add("@StatusID", SqlDbType.Int).Value = VO.Status.Values.Active
             End With
 
             Return QueryDataTable(sqlComm, sqlTrans, 300)
@@ -162,7 +162,7 @@ Namespace DL
                                "   ID=@ID " & vbCrLf
 
                 .Parameters.Add("@ID", SqlDbType.Int).Value = intID
-                .Parameters.Add("@StatusID", SqlDbType.Int).Value = Status.Values.InActive
+                .Parameters.Add("@StatusID", SqlDbType.Int).Value = VO.Status.Values.InActive
             End With
 
             Try

@@ -224,7 +224,7 @@ Namespace DL
                                "   ID=@ID " & vbCrLf
 
                 .Parameters.Add("@ID", SqlDbType.Int).Value = intID
-                .Parameters.Add("@StatusID", SqlDbType.Int).Value = Status.Values.InActive
+                .Parameters.Add("@StatusID", SqlDbType.Int).Value = VO.Status.Values.InActive
             End With
 
             Try

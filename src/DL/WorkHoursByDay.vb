@@ -147,6 +147,7 @@ Namespace DL
                              & "   ID=@ID " & vbCrLf
 
                 .Parameters.Add("@ID", SqlDbType.Int).Value = intID
+                .Parameters.Add("@StatusID", SqlDbType.Int).Value = VO.Status.Values.InActive
             End With
             Try
                 SQL.ExecuteNonQuery(cmd, sqlTrans)

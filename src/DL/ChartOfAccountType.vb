@@ -1,0 +1,336 @@
+Imports ERPSLib.VO
+Imports ERPSLib.UI
+Imports System.Data.SqlClient
+
+Namespace DL
+''' <summary>
+''' Reads and writes mstChartOfAccountType. Every method runs its command on the connection and
+''' transaction passed in, and commit or rollback is left to the caller.
+''' </summary>
+Public Class ChartOfAccountType
+    Public Shared Function ListData(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction) As DataTable
+        'Deklarasi 
+        Dim sqlCOM As New SqlCommand
+
+        'Setting SQL Command
+        With sqlCOM
+            'Setting Properties SQL Command
+            .Connection = sqlCon
+            .Transaction = sqlTrans
+            .CommandType = CommandType.Text
+
+            ' The inner join leaves out a type whose StatusID has no match in mstStatus. Types of
+            ' every status are listed.
+            .CommandText = "SELECT " & vbCrLf &
+                            "     A.ID, A.Name, A.StatusID,B.Name AS StatusInfo, " &
+                            " A.CreatedBy, A.CreatedDate, A.LogBy, A.LogDate  " & vbCrLf &
+                            "FROM mstChartOfAccountType A " & vbCrLf &
+                            "INNER JOIN mstStatus B " & " ON  " & vbCrLf &
+                            "    A.StatusID=B.ID" & vbCrLf
+
+
+        End With
+
+        'Eksekusi Query
+        Return SQL.QueryDataTable(sqlCOM, sqlTrans, 300)
+    End Function
+
+    Public Shared Function ListDataForCombo(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction) As DataTable
+        'Deklarasi 
+        Dim sqlCOM As New SqlCommand
+
+        'Setting SQL Command
+        With sqlCOM
+            'Setting Properties SQL Command
+            .Connection = sqlCon
+            .Transaction = sqlTrans
+            .CommandType = CommandType.Text
+
+            ' Only types with the Active status are returned, with just ID and Name for a
+            ' drop-down.
+            .CommandText = "SELECT " & vbCrLf &
+                            "     A.ID, A.Name " & vbCrLf &
+                            "FROM mstChartOfAccountType A " & vbCrLf &
+                            "WHERE " & vbCrLf &
+                            "    A.StatusID=@StatusID" & vbCrLf
+
+            'Setting Value untuk masing-masing parameter.
+            .Parameters.Add("@StatusID", SqlDbType.Int).Value = ERPSLib.VO.Status.Values.Active
+        End With
+
+        'Eksekusi Query
+        Return SQL.QueryDataTable(sqlCOM, sqlTrans, 300)
+    End Function
+
+    Public Shared Sub SaveData(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, _
+                           ByVal bolNew As Boolean, ByVal clsData As VO.ChartOfAccountType)
+        'Deklarasi 
+        Dim sqlCOM As New SqlCommand
+
+        'Setting SQL Command
+        With sqlCOM
+            'Setting Properties SQL Command
+            .Connection = sqlCon
+            .Transaction = sqlTrans
+            ' An UPDATE whose ID has no row matches nothing and changes nothing.
+            .CommandType = CommandType.Text
+
+            'Setting Query
+            If bolNew = True Then
+                'INSERT Data 
+                .CommandText = "INSERT INTO mstChartOfAccountType " & vbCrLf & _
+                               "    (ID, Name, StatusID, CreatedBy, CreatedDate, LogBy, LogDate)   " & vbCrLf & _
+                               "VALUES " & vbCrLf & _
+                               "    (@ID, @Name, @StatusID, @LogBy, GETDATE(), @LogBy, GETDATE())  " & vbCrLf
+            Else
+                'UPDATE Data 
+                .CommandText = "UPDATE mstChartOfAccountType SET " & vbCrLf & _
+                               "    Name=@Name, " & vbCrLf & _
+                               "    StatusID=@StatusID, " & vbCrLf & _
+                               "    LogInc=LogInc+1, " & vbCrLf & _
+                               "    LogBy=@LogBy, " & vbCrLf & _
+                               "    LogDate=GETDATE() " & vbCrLf & _
+                               "WHERE " & vbCrLf & _
+                               "    ID=@ID " & vbCrLf
+            End If
+
+            'Setting Value untuk masing-masing parameter.
+            .Parameters.Add("@ID", SqlDbType.Int).Value = clsData.ID 'PK
+            .Parameters.Add("@Name", SqlDbType.VarChar, 100).Value = clsData.Name
+            .Parameters.Add("@StatusID", SqlDbType.Int).Value = clsData.StatusID
+            .Parameters.Add("@LogBy", SqlDbType.VarChar, 20).Value = clsData.LogBy
+
+        End With
+
+        'Eksekusi Query
+        Try
+            SQL.ExecuteNonQuery(sqlCOM, sqlTrans)
+        Catch ex As SqlException
+            Throw ex
+        End Try
+    End Sub
+
+    Public Shared Function GetDetail(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, _
+                                     ByVal intID As Integer) As VO.ChartOfAccountType
+        'Deklarasi 
+        Dim sqlCOM As New SqlCommand
+        Dim sqlDR As SqlDataReader = Nothing
+
+        ' When no row matches, this fresh object is returned unfilled rather than Nothing.
+        GetDetail = New VO.ChartOfAccountType
+
+        Try
+            'Setting SQL Command
+            With sqlCOM
+                'Setting Properties SQL Command
+                .Connection = sqlCon
+                .Transaction = sqlTrans
+                .CommandType = CommandType.Text
+
+                .CommandText = "SELECT TOP 1 " & vbCrLf & _
+                               "    A.ID, A.Name, A.StatusID, A.LogBy, A.LogDate  " & vbCrLf & _
+                               "FROM mstChartOfAccountType A " & vbCrLf & _
+                               "WHERE " & vbCrLf & _
+                               "    ID=@ID " & vbCrLf
+
+                'Setting Value untuk masing-masing parameter.
+                .Parameters.Add("@ID", SqlDbType.Int).Value = intID
+            End With
+
+            'Eksekusi Query
+            sqlDR = SQL.ExecuteReader(sqlCon, sqlCOM, 300)
+
+            'Pengecekan Data
+            With sqlDR
+                If (.HasRows) Then
+                    'Jika Data Ada
+                    'Baca data satu per satu  
+                    Call .Read()
+                    'Lalu masukan datanya ke Class yang bertipe VO
+                    GetDetail.ID = CInt(.Item("ID"))
+                    GetDetail.Name = CStr(.Item("Name"))
+                    GetDetail.StatusID = CInt(.Item("StatusID"))
+                    GetDetail.LogBy = CStr(.Item("LogBy"))
+                    ' CDate also throws on DBNull, so a row with no LogDate cannot be read here.
+                    GetDetail.LogDate = CDate(.Item("LogDate"))
+                End If
+            End With
+        Catch ex As Exception
+            Throw ex
+        Finally
+            ' The reader is closed even on error. A SqlConnection allows only one open reader
+            ' unless MARS is enabled, so the next command on sqlCon depends on this.
+            If Not sqlDR Is Nothing Then sqlDR.Close()
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Soft delete that only sets StatusID to InActive. The row stays, so GetMaxID never hands its
+    ''' ID out again. LogInc, LogBy and LogDate are left unchanged.
+    ''' </summary>
+    Public Shared Sub DeleteData(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, ByVal intID As Integer)
+        'Deklarasi 
+        Dim sqlCOM As New SqlCommand
+
+
+        'Setting SQL Command
+        With sqlCOM
+            'Setting Properties SQL Command
+            .Connection = sqlCon
+            .Transaction = sqlTrans
+            .CommandType = CommandType.Text
+
+            .CommandText = "UPDATE mstChartOfAccountType " & vbCrLf &
+                           "SET StatusID=@StatusID " & vbCrLf &
+                           "WHERE " & vbCrLf &
+                           "   ID=@ID " & vbCrLf
+
+
+            'Setting Value untuk masing-masing parameter.
+            .Parameters.Add("@ID", SqlDbType.Int).Value = intID
+            .Parameters.Add("@StatusID", SqlDbType.Int).Value = VO.Status.Values.InActive
+        End With
+
+        'Eksekusi Query
+        Try
+            SQL.ExecuteNonQuery(sqlCOM, sqlTrans)
+        Catch ex As SqlException
+            Throw ex
+        End Try
+    End Sub
+
+    Public Shared Function GetMaxID(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction) As Integer
+        'DEKLARASI
+        Dim sqlCOM As New SqlCommand
+        Dim sqlDR As SqlDataReader = Nothing
+        'INISIALISASI
+        GetMaxID = 1
+
+        Try
+            'SETTING SQL COMMAND
+            With sqlCOM
+                'SETTING PROPERTIES SQL COMMAND
+                .Connection = sqlCon
+                .Transaction = sqlTrans
+                .CommandType = CommandType.Text
+                'SQL Command untuk mengambil data 
+                .CommandText = "SELECT TOP 1 " & vbCrLf & _
+                               "   ID=ISNULL(MAX(ID),0) " & vbCrLf & _
+                               "FROM mstChartOfAccountType " & vbCrLf
+            End With
+            'EKSEKUSI QUERY
+            sqlDR = SQL.ExecuteReader(sqlCon, sqlCOM, 300)
+            'PENGECEKAN DATA
+            With sqlDR
+                If (.HasRows) Then
+                    Call .Read()
+                    'JIKA ADA MAKA AMBIL ID NYA
+                    GetMaxID = .Item("ID") + 1
+                End If
+            End With
+
+        Catch ex As Exception
+            Throw ex
+        Finally
+            If Not sqlDR Is Nothing Then
+                sqlDR.Close()
+            End If
+        End Try
+    End Function
+
+    Public Shared Function CollectDataForPostToHO(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction) As DataTable
+        'Deklarasi 
+        Dim sqlCOM As New SqlCommand
+
+        'Setting SQL Command
+        With sqlCOM
+            'Setting Properties SQL Command
+            .Connection = sqlCon
+            .Transaction = sqlTrans
+            .CommandType = CommandType.Text
+
+            ' Returns every row whatever its status, with the columns SaveDataAll writes,
+            ' including LogInc, so the rows can be written back as they are.
+            .CommandText = "SELECT [ID]" & vbCrLf & _
+                            "      ,[Name]" & vbCrLf & _
+                            "      ,[StatusID]" & vbCrLf & _
+                            "      ,[CreatedBy]" & vbCrLf & _
+                            "      ,[CreatedDate]" & vbCrLf & _
+                            "      ,[LogBy]" & vbCrLf & _
+                            "      ,[LogDate]" & vbCrLf & _
+                            "      ,[LogInc]" & vbCrLf & _
+                            "  FROM [dbo].[mstChartOfAccountType]" & vbCrLf
+
+        End With
+
+        'Eksekusi Query
+        Return SQL.QueryDataTable(sqlCOM, sqlTrans, 300)
+    End Function
+
+    Public Shared Sub SaveDataAll(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, ByVal clsData As VO.ChartOfAccountType)
+        'Deklarasi 
+        Dim sqlCOM As New SqlCommand
+
+        'Setting SQL Command
+        With sqlCOM
+            'Setting Properties SQL Command
+            .Connection = sqlCon
+            .Transaction = sqlTrans
+            .CommandType = CommandType.Text
+
+            ' Unlike SaveData, this insert takes CreatedDate, LogDate and LogInc from clsData
+            ' instead of GETDATE() and a counter, so a copied row keeps the dates and edit count
+            ' of its source row.
+            .CommandText = "INSERT INTO mstChartOfAccountType " & vbCrLf & _
+                               "    (ID, Name, StatusID, CreatedBy, CreatedDate, LogBy, LogDate, LogInc)   " & vbCrLf & _
+                               "VALUES " & vbCrLf & _
+                               "    (@ID, @Name, @StatusID, @CreatedBy, @CreatedDate, @LogBy, @LogDate, @LogInc)  " & vbCrLf
+
+            'Setting Value untuk masing-masing parameter.
+            .Parameters.Add("@ID", SqlDbType.Int).Value = clsData.ID 'PK
+            .Parameters.Add("@Name", SqlDbType.VarChar, 100).Value = clsData.Name
+            .Parameters.Add("@StatusID", SqlDbType.Int).Value = clsData.StatusID
+            .Parameters.Add("@CreatedBy", SqlDbType.VarChar, 20).Value = clsData.CreatedBy
+            .Parameters.Add("@CreatedDate", SqlDbType.DateTime).Value = clsData.CreatedDate
+            .Parameters.Add("@LogBy", SqlDbType.VarChar, 20).Value = clsData.LogBy
+            .Parameters.Add("@LogDate", SqlDbType.DateTime).Value = clsData.LogDate
+            .Parameters.Add("@LogInc", SqlDbType.Int).Value = clsData.LogInc
+
+        End With
+
+        'Eksekusi Query
+        Try
+            SQL.ExecuteNonQuery(sqlCOM, sqlTrans)
+        Catch ex As SqlException
+            Throw ex
+        End Try
+    End Sub
+
+    Public Shared Sub DeleteDataAll(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction)
+        'Deklarasi 
+        Dim sqlCOM As New SqlCommand
+
+
+        'Setting SQL Command
+        With sqlCOM
+            'Setting Properties SQL Command
+            .Connection = sqlCon
+            .Transaction = sqlTrans
+            .CommandType = CommandType.Text
+
+            ' Removes every type row, active or inactive. Run it on the same transaction as the
+            ' SaveDataAll inserts that refill the table, so a failed reload can be rolled back as
+            ' one unit.
+            .CommandText = "DELETE mstChartOfAccountType " & vbCrLf
+
+        End With
+
+        'Eksekusi Query
+        Try
+            SQL.ExecuteNonQuery(sqlCOM, sqlTrans)
+        Catch ex As SqlException
+            Throw ex
+        End Try
+    End Sub
+End Class
+End Namespace

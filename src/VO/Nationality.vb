@@ -1,0 +1,8 @@
+Namespace VO
+Public Class Nationality
+    Inherits Common
+    Public Property ID As Integer
+    Public Property Name As String
+    Public Property StatusID As Integer
+End Class
+End Namespace
