@@ -6,13 +6,20 @@
 Public Class Database
     Implements IDisposable
 
-    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "erpslib-tests", Guid.NewGuid().ToString("N"))
+    Public ReadOnly Folder As String
+    Public ReadOnly Name As String
 
     Public Sub New()
         Me.New(True)
     End Sub
 
-    Friend Sub New(bolMigrate As Boolean)
+    ''' <summary>
+    ''' strFolder puts a second database beside another one; only the first one's Dispose clears the
+    ''' folder.
+    ''' </summary>
+    Friend Sub New(bolMigrate As Boolean, Optional strFolder As String = Nothing, Optional strName As String = "ERPS")
+        Folder = If(strFolder, Path.Combine(Path.GetTempPath(), "erpslib-tests", Guid.NewGuid().ToString("N")))
+        Name = strName
         Use()
         Execute(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Database", "Schema.sql")))
         If bolMigrate Then ERPSLib.BL.Migration.Migrate()
@@ -20,7 +27,7 @@ Public Class Database
 
     Public Sub Use()
         ERPSLib.VO.DefaultServer.Server = Folder
-        ERPSLib.VO.DefaultServer.Database = "ERPS"
+        ERPSLib.VO.DefaultServer.Database = Name
         ERPSLib.UI.usUserApp.UserID = "TESTER"
         ERPSLib.UI.usUserApp.CompanyID = 2
         ERPSLib.UI.usUserApp.ProgramID = 1

@@ -1,0 +1,78 @@
+Imports System.Reflection
+Imports ERPSLib
+
+''' <summary>
+''' The head-office copy of the masters: CollectDataForPostToHO at one database, DeleteDataAll
+''' (the server and database overload where a class has it) and SaveDataAll at another database in
+''' the same folder.
+''' </summary>
+Public Class HeadOfficeCopyTests
+    Implements IClassFixture(Of Database)
+
+    Private ReadOnly db As Database
+    Private Shared ReadOnly arrMasters() As String = {"Program", "Status", "UOM", "Gender", "BloodType", "MaritalStatus", "Nationality", "Religion",
+                                                      "SalaryType", "PaymentTerm", "PaymentReferences", "PaymentType", "ChartOfAccountType", "CheckType"}
+
+    Public Sub New(db As Database)
+        Me.db = db
+        db.Use()
+    End Sub
+
+    Private Shared Function CallBL(strClass As String, strMethod As String, ParamArray arrArgs() As Object) As Object
+        Dim t As Type = GetType(BL.UOM).Assembly.GetType("ERPSLib.BL." & strClass)
+        Return t.GetMethods().Single(Function(m) m.Name = strMethod AndAlso m.GetParameters().Length = arrArgs.Length).Invoke(Nothing, arrArgs)
+    End Function
+
+    ''' <summary>The master's VO with every column of the row that it has a property for.</summary>
+    Private Shared Function ToVO(strClass As String, dr As DataRow) As Object
+        Dim clsData As Object = Activator.CreateInstance(GetType(VO.UOM).Assembly.GetType("ERPSLib.VO." & strClass))
+        For Each dc As DataColumn In dr.Table.Columns
+            Dim p As PropertyInfo = clsData.GetType().GetProperty(dc.ColumnName)
+            If p IsNot Nothing AndAlso Not IsDBNull(dr(dc)) Then p.SetValue(clsData, Convert.ChangeType(dr(dc), p.PropertyType))
+        Next
+        Return clsData
+    End Function
+
+    <Fact>
+    Public Sub Masters_AreCopiedIntoAnotherDatabase_ReplacingWhatWasThere()
+        BL.BloodType.SaveData(True, New VO.BloodType With {.Name = "AB", .StatusID = VO.Status.Values.Active, .LogBy = "TESTER"})
+        BL.MaritalStatus.SaveData(True, New VO.MaritalStatus With {.Name = "KAWIN", .StatusID = VO.Status.Values.Active, .LogBy = "TESTER"})
+        BL.UOM.SaveData(True, New VO.UOM With {.Code = "KG", .Name = "KILOGRAM", .StatusID = VO.Status.Values.Active, .LogBy = "TESTER"})
+        BL.Program.DeleteData(BL.Program.SaveData(True, New VO.Program With {.Name = "KARET", .LogBy = "TESTER"}))
+        db.Execute("INSERT INTO mstCheckType (ID, Initial, Name, StatusID) VALUES (1, 'I', 'MASUK', 1)")
+
+        Dim dbHO As New Database(True, db.Folder, "HO")
+        BL.BloodType.SaveData(True, New VO.BloodType With {.Name = "LAMA", .StatusID = VO.Status.Values.Active, .LogBy = "TESTER"})
+
+        db.Use()
+        Dim dicData As New Dictionary(Of String, DataTable)
+        BL.Server.ServerDefault()
+        Using sqlCon As SqlConnection = ERPSLib.DL.SQL.OpenConnection()
+            For Each strClass In arrMasters
+                dicData(strClass) = CallBL(strClass, "CollectDataForPostToHO", sqlCon, Nothing)
+            Next
+        End Using
+
+        BL.MaritalStatus.DeleteDataAll(db.Folder, dbHO.Name, "", "")
+        BL.BloodType.DeleteDataAll(db.Folder, dbHO.Name, "", "")
+        Using sqlCon As SqlConnection = ERPSLib.DL.SQL.OpenConnection()
+            Dim sqlTrans As SqlTransaction = sqlCon.BeginTransaction()
+            For Each strClass In arrMasters
+                If strClass <> "BloodType" AndAlso strClass <> "MaritalStatus" Then CallBL(strClass, "DeleteDataAll", sqlCon, sqlTrans)
+                For Each dr As DataRow In dicData(strClass).Rows
+                    CallBL(strClass, "SaveDataAll", sqlCon, sqlTrans, ToVO(strClass, dr))
+                Next
+            Next
+            sqlTrans.Commit()
+        End Using
+
+        For Each strClass In arrMasters
+            Assert.Equal(db.Scalar("SELECT COUNT(ID) FROM mst" & strClass), dbHO.Scalar("SELECT COUNT(ID) FROM mst" & strClass))
+        Next
+        dbHO.Use()
+        Assert.Equal({"AB"}, BL.BloodType.ListData().Rows.Cast(Of DataRow)().Select(Function(dr) CStr(dr("Name"))))
+        Assert.True(BL.Program.GetDetail(1).IsDeleted)
+        Assert.Equal("KILOGRAM", BL.UOM.GetDetail(1).Name)
+        Assert.Equal("MASUK", CStr(BL.CheckType.ListDataForCombo().Rows.Cast(Of DataRow)().Single()("Name")))
+    End Sub
+End Class
