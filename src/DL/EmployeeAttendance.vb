@@ -4,7 +4,7 @@ Public Class EmployeeAttendance
 
 #Region "CRUD"
     Public Shared Function ListData(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, intCompanyID As Integer, intProgramID As Integer,
-                                    dtmDateFrom As Date, dtmDateTo As Date, intStatusID As Integer, strEmployeeID As String) As DataTable
+                                    dtmDateFrom As Date, dtmDateTo As Date, Optional intStatusID As Integer = 0, Optional strEmployeeID As String = "") As DataTable
         Dim sqlCmd As New SqlClient.SqlCommand
         With sqlCmd
             .Connection = sqlCon

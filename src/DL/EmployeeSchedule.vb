@@ -50,7 +50,7 @@ Public Class EmployeeSchedule
          .Parameters.Add("@StatusID", SqlDbType.Int).Value = intStatusID
       End With
 
-      Return ERPSLib.SQL.QueryDataTable(sqlCmd, sqlTrans, 300)
+      Return SQL.QueryDataTable(sqlCmd, sqlTrans, 300)
    End Function
 
    ''' <summary>
@@ -110,7 +110,7 @@ Public Class EmployeeSchedule
       End With
 
       Try
-         ERPSLib.SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
+         SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
 
       Catch ex As SqlException
          Throw ex
@@ -143,7 +143,7 @@ Public Class EmployeeSchedule
 
             .Parameters.Add("@ID", SqlDbType.VarChar, 100).Value = strID
          End With
-         sqlDR = ERPSLib.SQL.ExecuteReader(sqlCon, sqlCmd, 300)
+         sqlDR = SQL.ExecuteReader(sqlCon, sqlCmd, 300)
 
          With sqlDR
             If .HasRows = True Then
@@ -207,7 +207,7 @@ Public Class EmployeeSchedule
       End With
 
       Try
-         ERPSLib.SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
+         SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
 
       Catch ex As Exception
          Throw ex
@@ -245,7 +245,7 @@ Public Class EmployeeSchedule
             .Parameters.Add("@ID", SqlDbType.VarChar, strNewID.Length).Value = strNewID
             .Parameters.Add("@Length", SqlDbType.Int).Value = strNewID.Length
          End With
-         sqlDR = ERPSLib.SQL.ExecuteReader(sqlCon, sqlCmd, 300)
+         sqlDR = SQL.ExecuteReader(sqlCon, sqlCmd, 300)
 
          With sqlDR
             If .HasRows = True Then
@@ -286,7 +286,7 @@ Public Class EmployeeSchedule
             .Parameters.Add("@TransactionNumber", SqlDbType.VarChar, 100).Value = strTransactionNumber
             .Parameters.Add("@ID", SqlDbType.VarChar, 100).Value = strID
          End With
-         sqlDR = ERPSLib.SQL.ExecuteReader(sqlCon, sqlCmd, 300)
+         sqlDR = SQL.ExecuteReader(sqlCon, sqlCmd, 300)
 
          With sqlDR
             If .HasRows = True Then bolResult = True
@@ -324,7 +324,7 @@ Public Class EmployeeSchedule
 
             .Parameters.Add("@ID", SqlDbType.VarChar, 100).Value = strID
          End With
-         sqlDR = ERPSLib.SQL.ExecuteReader(sqlCon, sqlCmd, 300)
+         sqlDR = SQL.ExecuteReader(sqlCon, sqlCmd, 300)
 
          With sqlDR
             If .HasRows = True Then
@@ -367,7 +367,7 @@ Public Class EmployeeSchedule
 
             .Parameters.Add("@ID", SqlDbType.VarChar, 100).Value = strID
          End With
-         sqlDR = ERPSLib.SQL.ExecuteReader(sqlCon, sqlCmd, 300)
+         sqlDR = SQL.ExecuteReader(sqlCon, sqlCmd, 300)
 
          With sqlDR
             If .HasRows = True Then
@@ -414,7 +414,7 @@ Public Class EmployeeSchedule
       End With
 
       Try
-         ERPSLib.SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
+         SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
 
       Catch ex As Exception
          Throw ex
@@ -442,7 +442,7 @@ Public Class EmployeeSchedule
       End With
 
       Try
-         ERPSLib.SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
+         SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
 
       Catch ex As Exception
          Throw ex
@@ -476,7 +476,7 @@ Public Class EmployeeSchedule
          .Parameters.Add("@EmployeeScheduleID", SqlDbType.VarChar, 100).Value = strEmployeeScheduleID
       End With
 
-      Return ERPSLib.SQL.QueryDataTable(sqlCmd, sqlTrans, 300)
+      Return SQL.QueryDataTable(sqlCmd, sqlTrans, 300)
    End Function
 
    ''' <summary>
@@ -503,7 +503,7 @@ Public Class EmployeeSchedule
          .Parameters.Add("@EmployeeID", SqlDbType.VarChar, 100).Value = strEmployeeID
       End With
 
-      Return ERPSLib.SQL.QueryDataTable(sqlCmd, sqlTrans, 300)
+      Return SQL.QueryDataTable(sqlCmd, sqlTrans, 300)
    End Function
 
    ''' <summary>
@@ -531,7 +531,7 @@ Public Class EmployeeSchedule
       End With
 
       Try
-         ERPSLib.SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
+         SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
 
       Catch ex As SqlException
          Throw ex
@@ -555,7 +555,7 @@ Public Class EmployeeSchedule
       End With
 
       Try
-         ERPSLib.SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
+         SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
 
       Catch ex As SqlException
          Throw ex
@@ -582,7 +582,7 @@ Public Class EmployeeSchedule
       End With
 
       Try
-         ERPSLib.SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
+         SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
 
       Catch ex As SqlException
          Throw ex
@@ -619,7 +619,7 @@ Public Class EmployeeSchedule
             .Parameters.Add("@EmployeeScheduleID", SqlDbType.VarChar, 100).Value = strEmployeeScheduleID
             .Parameters.Add("@EmployeeID", SqlDbType.VarChar, 100).Value = strEmployeeID
          End With
-         sqlDR = ERPSLib.SQL.ExecuteReader(sqlCon, sqlCmd, 300)
+         sqlDR = SQL.ExecuteReader(sqlCon, sqlCmd, 300)
 
          With sqlDR
             If .HasRows = True Then
@@ -670,7 +670,7 @@ Public Class EmployeeSchedule
          .Parameters.Add("@EmployeeScheduleID", SqlDbType.VarChar, 100).Value = strEmployeeScheduleID
       End With
 
-      Return ERPSLib.SQL.QueryDataTable(sqlCmd, sqlTrans, 300)
+      Return SQL.QueryDataTable(sqlCmd, sqlTrans, 300)
    End Function
 
    ''' <summary>
@@ -698,7 +698,7 @@ Public Class EmployeeSchedule
       End With
 
       Try
-         ERPSLib.SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
+         SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
 
       Catch ex As Exception
          Throw ex
@@ -730,7 +730,7 @@ Public Class EmployeeSchedule
 
             .Parameters.Add("@EmployeeScheduleID", SqlDbType.VarChar, 100).Value = strEmployeeScheduleID
          End With
-         sqlDR = ERPSLib.SQL.ExecuteReader(sqlCon, sqlCmd, 300)
+         sqlDR = SQL.ExecuteReader(sqlCon, sqlCmd, 300)
 
          With sqlDR
             If .HasRows = True Then

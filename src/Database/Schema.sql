@@ -82,6 +82,7 @@ CREATE TABLE mstCheckType (
 CREATE TABLE mstCompany (
     ID INT NOT NULL PRIMARY KEY DEFAULT (0),
     Address VARCHAR(250) NOT NULL DEFAULT (''),
+    CompanyInitial VARCHAR(250) NOT NULL DEFAULT (''),
     Name VARCHAR(250) NOT NULL DEFAULT ('')
 )
 CREATE TABLE mstCompanyBankAccount (

@@ -4,7 +4,8 @@
 ' - [brackets], dbo. prefixes and CLUSTERED go; OtherDb.dbo.Table reads OtherDb.Table (attached);
 ' - SELECT TOP n becomes LIMIT n at the end of that SELECT; Alias=expression in a select list becomes
 '   expression AS Alias; DELETE tbl becomes DELETE FROM tbl;
-' - GETDATE(), ISNULL, LEFT, RIGHT and CONVERT(DATE, x) become SQLite calls that give the same value;
+' - GETDATE(), GETDATE()-n (n days back), ISNULL, LEFT, RIGHT and CONVERT(DATE, x) become SQLite calls
+'   that give the same value;
 ' - text columns of a CREATE TABLE or ALTER TABLE ADD compare without case (COLLATE NOCASE), and
 '   VARCHAR(MAX) is a plain VARCHAR;
 ' - SQLite refuses a non-constant default in ALTER TABLE ADD, so there GETDATE() is written as the
@@ -74,6 +75,7 @@ Namespace System.Data.SqlClient
                 If Regex.IsMatch(st, "^\s*ALTER\s+TABLE\b", Opt) Then
                     st = Regex.Replace(st, "\bGETDATE\s*\(\s*\)", "'" & FormatDate(Date.Now) & "'", Opt)
                 End If
+                st = Regex.Replace(st, "\bGETDATE\s*\(\s*\)\s*-\s*(\d+)", SqlNow.Replace("'localtime'", "'localtime','-$1 days'"), Opt)
                 st = Regex.Replace(st, "\bGETDATE\s*\(\s*\)", SqlNow, Opt)
                 st = Regex.Replace(st, "^(\s*DELETE)\s+(?!FROM\b)", "$1 FROM ", Opt)
                 st = RewriteTop(st)

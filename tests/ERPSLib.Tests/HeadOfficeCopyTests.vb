@@ -43,6 +43,7 @@ Public Class HeadOfficeCopyTests
 
         Dim dbHO As New Database(True, db.Folder, "HO")
         BL.BloodType.SaveData(True, New VO.BloodType With {.Name = "LAMA", .StatusID = VO.Status.Values.Active, .LogBy = "TESTER"})
+        BL.WorkHoursByDay.SaveData(True, New VO.WorkHoursByDay With {.Name = "SENIN", .WorkDay = 1, .WorkHours = 8, .StatusID = VO.Status.Values.Active, .Remarks = "", .LogBy = "TESTER"})
 
         db.Use()
         Dim dicData As New Dictionary(Of String, DataTable)
@@ -55,6 +56,7 @@ Public Class HeadOfficeCopyTests
 
         BL.MaritalStatus.DeleteDataAll(db.Folder, dbHO.Name, "", "")
         BL.BloodType.DeleteDataAll(db.Folder, dbHO.Name, "", "")
+        BL.WorkHoursByDay.DeleteDataAll(db.Folder, dbHO.Name, "", "")
         Using sqlCon As SqlConnection = ERPSLib.DL.SQL.OpenConnection()
             Dim sqlTrans As SqlTransaction = sqlCon.BeginTransaction()
             For Each strClass In arrMasters
@@ -69,6 +71,7 @@ Public Class HeadOfficeCopyTests
         For Each strClass In arrMasters
             Assert.Equal(db.Scalar("SELECT COUNT(ID) FROM mst" & strClass), dbHO.Scalar("SELECT COUNT(ID) FROM mst" & strClass))
         Next
+        Assert.Equal(0D, dbHO.Scalar("SELECT COUNT(ID) FROM mstWorkHoursByDay"))
         dbHO.Use()
         Assert.Equal({"AB"}, BL.BloodType.ListData().Rows.Cast(Of DataRow)().Select(Function(dr) CStr(dr("Name"))))
         Assert.True(BL.Program.GetDetail(1).IsDeleted)
