@@ -13,6 +13,10 @@ Namespace System.Data.SqlClient
         Private ReadOnly cmdInner As SqliteCommand
         Private ReadOnly rdrInner As SqliteDataReader
         Private ReadOnly arrKinds() As Type
+        ' The first row is read ahead, so that a column whose type only its values tell has a
+        ' type before Read (DataTable.Load asks for it first).
+        Private ReadOnly bolFirstRow As Boolean
+        Private bolAhead As Boolean = True
 
         Friend Sub New(cmd As SqliteCommand, rdr As SqliteDataReader, dicCasts As Dictionary(Of String, String))
             cmdInner = cmd
@@ -26,6 +30,7 @@ Namespace System.Data.SqlClient
                 End If
                 arrKinds(i) = TSql.KindOf(strType)
             Next
+            bolFirstRow = rdr.Read()
         End Sub
 
         Public Overrides ReadOnly Property Depth As Integer
@@ -72,6 +77,10 @@ Namespace System.Data.SqlClient
 
         Public Overrides Function Read() As Boolean
             Try
+                If bolAhead Then
+                    bolAhead = False
+                    Return bolFirstRow
+                End If
                 Return rdrInner.Read()
             Catch ex As SqliteException
                 Throw New SqlException(ex.Message, ex)
@@ -108,7 +117,7 @@ Namespace System.Data.SqlClient
 
         Public Overrides Function GetFieldType(ordinal As Integer) As Type
             If arrKinds(ordinal) IsNot Nothing Then Return arrKinds(ordinal)
-            Dim v As Object = If(rdrInner.HasRows AndAlso Not rdrInner.IsDBNull(ordinal), GetValue(ordinal), Nothing)
+            Dim v As Object = If(bolFirstRow AndAlso Not rdrInner.IsDBNull(ordinal), GetValue(ordinal), Nothing)
             Return If(v Is Nothing, GetType(String), v.GetType())
         End Function
 
