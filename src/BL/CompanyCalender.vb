@@ -14,8 +14,8 @@ Public Class CompanyCalender
         Server.ServerDefault()
 
         Using sqlCon As SqlClient.SqlConnection = DL.SQL.OpenConnection
-            dtbData = DL.CompanyCalender.ListData(sqlCon, sqlTrans, intProgramID, _
-                                                   intCompanyID, dtmDateFrom, _
+            dtbData = DL.CompanyCalender.ListData(sqlCon, sqlTrans, intCompanyID, _
+                                                   intProgramID, dtmDateFrom, _
                                                    dtmDateTo, intStatusID)
         End Using
 

@@ -8,7 +8,7 @@ Public Class EmployeeSchedule
         Call Server.ServerVPS()
         Using con As SqlConnection = DL.SQL.OpenConnection
             ' The returned DataTable stays usable after the Using block disposes the connection.
-            Return DL.EmployeeSchedule.ListData(con, Nothing, intProgramID, intCompanyID, dtmDateFrom, dtmDateTo, intStatusID)
+            Return DL.EmployeeSchedule.ListData(con, Nothing, intCompanyID, intProgramID, dtmDateFrom, dtmDateTo, intStatusID)
         End Using
     End Function
 

@@ -29,6 +29,7 @@ Public Class PostData
             Dim tran As SqlClient.SqlTransaction = cn.BeginTransaction
             Try
                 If bolNew = True Then
+                    clsData.ID = GetNewID(cn, tran, clsData.ProgramID, clsData.CompanyID, clsData.ModuleID)
                 End If
                 DL.PostData.SaveData(cn, tran, bolNew, clsData)
                 tran.Commit()
