@@ -816,7 +816,7 @@ Public Class Delivery
             .Parameters.Add("@ID", SqlDbType.VarChar, 100).Value = strID
             .Parameters.Add("@StatusID", SqlDbType.Int).Value = VO.Status.Values.Submit
             ' Declared with 20 characters, the same size as SubmitBy in the sync insert.
-            .Parameters.Add("@LogBy", SqlDbType.VarChar, 20).Value = usUserApp.UserID
+            .Parameters.Add("@LogBy", SqlDbType.VarChar, 20).Value = UI.usUserApp.UserID
         End With
         Try
             SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
@@ -875,7 +875,7 @@ Public Class Delivery
                            "    ID=@ID " & vbCrLf
             .Parameters.Add("@ID", SqlDbType.VarChar, 100).Value = strID
             .Parameters.Add("@StatusID", SqlDbType.Int).Value = VO.Status.Values.Approved
-            .Parameters.Add("@LogBy", SqlDbType.VarChar, 20).Value = usUserApp.UserID
+            .Parameters.Add("@LogBy", SqlDbType.VarChar, 20).Value = UI.usUserApp.UserID
         End With
         Try
             SQL.ExecuteNonQuery(sqlCmd, sqlTrans)

@@ -82,7 +82,9 @@ Public Class Delivery
     Public Property ApproveL1Date As Date
     Public Property ApprovedBy As String
     Public Property ApprovedDate As Date
+    Public Property JournalID As String
     Public Property JournalIDTransport As String
+    Public Property IsNeedUpdate As Boolean
     Public Property IsPostedHO As Boolean
     Public Property IsEditHO As Boolean
     Public Property TotalPriceDeduction As Decimal

@@ -77,7 +77,9 @@ Public Class Receive
     Public Property ApproveL1Date As Date
     Public Property ApprovedBy As String
     Public Property ApprovedDate As Date
+    Public Property JournalID As String
     Public Property JournalIDFee As String
+    Public Property IsNeedUpdate As Boolean
     Public Property IsPostedHO As Boolean
     Public Property IsEditHO As Boolean
 

@@ -88,6 +88,7 @@ Public Class TemporaryDelivery
     Public Property ApproveL1Date As DateTime
     Public Property ApprovedBy As String
     Public Property ApprovedDate As DateTime
+    Public Property JournalID As String
     Public Property JournalIDTransport As String
     ''' <summary>
     ''' A new instance starts as SaveAsDraft until a caller sets another action.
