@@ -116,4 +116,31 @@ Public Class DeliveryTests
         Assert.True(BL.Delivery.GetDetail(lstIDs(0)).IsPostedGL)
         Assert.Contains("generate jurnal", Assert.ThrowsAny(Of Exception)(Function() BL.Delivery.Unapprove(lstIDs(1), "")).Message)
     End Sub
+
+    <Fact>
+    Public Sub TemporaryDelivery_IsWeighedInAndOut_ThenSubmittedApprovedAndProtected()
+        Dim clsData As New VO.TemporaryDelivery With {.ProgramID = 1, .CompanyID = 2, .SCNumber = "", .ReferencesID = "", .BPID = 1, .TransporterID = 2, .ItemID = 1,
+            .CheckInDate = Today.AddDays(-2).AddHours(7), .CheckOutDate = Today.AddDays(-2).AddHours(8), .PaymentTerm = 1, .DueDate = Today, .DONumber = "", .SPBNumber = "",
+            .DriverName = "", .PlatNumber = "", .SegelNumber = "", .Specification = "", .Remarks = "", .ArrivalTarra = 2000, .LogBy = "TESTER", .Process = VO.Save.Process.CheckIn}
+        Dim strID As String = BL.TemporaryDelivery.SaveData(True, clsData)
+        Assert.StartsWith("TSD", strID)
+        clsData.Process = VO.Save.Process.Deduction
+        Assert.Contains("Timbang Keluar terlebih dahulu", Assert.ThrowsAny(Of Exception)(Function() BL.TemporaryDelivery.SaveData(False, clsData)).Message)
+        clsData.Process = VO.Save.Process.CheckOut
+        clsData.ArrivalBrutto = 12000
+        BL.TemporaryDelivery.SaveData(False, clsData)
+        Assert.Equal(12, BL.TemporaryDelivery.GetDetail(strID).StatusID)
+        Assert.Contains("telah Timbang Keluar", Assert.ThrowsAny(Of Exception)(Function() BL.TemporaryDelivery.SaveData(False, clsData)).Message)
+
+        BL.TemporaryDelivery.Submit(strID, "")
+        BL.TemporaryDelivery.Approve(strID, "")
+        Assert.Contains("telah APPROVED", Assert.ThrowsAny(Of Exception)(Function() BL.TemporaryDelivery.Approve(strID, "")).Message)
+        Assert.Contains("telah di Approve", Assert.ThrowsAny(Of Exception)(Sub() BL.TemporaryDelivery.DeleteData(strID, "", False)).Message)
+        BL.TemporaryDelivery.Unapprove(strID, "")
+        BL.TemporaryDelivery.Unsubmit(strID, "")
+        Assert.Equal(12, BL.TemporaryDelivery.GetDetail(strID).StatusID)
+        BL.TemporaryDelivery.DeleteData(strID, "", False)
+        Assert.Contains("sudah pernah dihapus", Assert.ThrowsAny(Of Exception)(Sub() BL.TemporaryDelivery.DeleteData(strID, "", False)).Message)
+        Assert.Single(BL.TemporaryDelivery.PrintBonPengirimanVer00(strID).Rows)
+    End Sub
 End Class
