@@ -166,48 +166,48 @@ Public Class GenerateGL
                 ' company, program and date range.
                 If clsData.TypeID = VO.GenerateGL.TypeValue.Receive Then
                     DL.Receive.UpdateJournalID(sqlCon, sqlTrans, _
-                                                clsData.CompanyID, clsData.ProgramID, clsData.DateFrom, clsData.DateTo, "")
+                                                clsData.ProgramID, clsData.CompanyID, clsData.DateFrom, clsData.DateTo, "")
                 End If
                 If clsData.TypeID = VO.GenerateGL.TypeValue.AccountPayable Then
                     DL.AccountPayable.UpdateJournalID(sqlCon, sqlTrans, _
-                                                        clsData.CompanyID, clsData.ProgramID, clsData.DateFrom, clsData.DateTo, "")
+                                                        clsData.ProgramID, clsData.CompanyID, clsData.DateFrom, clsData.DateTo, "")
                 End If
 
                 If clsData.TypeID = VO.GenerateGL.TypeValue.Sales Then
                     DL.Delivery.UpdateJournalID(sqlCon, sqlTrans, _
-                                                clsData.CompanyID, clsData.ProgramID, clsData.DateFrom, clsData.DateTo, "")
+                                                clsData.ProgramID, clsData.CompanyID, clsData.DateFrom, clsData.DateTo, "")
                 End If
                 If clsData.TypeID = VO.GenerateGL.TypeValue.AccountReceivable Then
                     DL.AccountReceivable.UpdateJournalID(sqlCon, sqlTrans, _
-                                                        clsData.CompanyID, clsData.ProgramID, clsData.DateFrom, clsData.DateTo, "")
+                                                        clsData.ProgramID, clsData.CompanyID, clsData.DateFrom, clsData.DateTo, "")
                 End If
                 If clsData.TypeID = VO.GenerateGL.TypeValue.Cost Then
                     DL.Cost.UpdateJournalID(sqlCon, sqlTrans, _
-                                            clsData.CompanyID, clsData.ProgramID, clsData.DateFrom, clsData.DateTo, "")
+                                            clsData.ProgramID, clsData.CompanyID, clsData.DateFrom, clsData.DateTo, "")
                 End If
 
                 ' Marks the same source rows as not posted, passing an empty string and
                 ' "2000/01/01".
                 If clsData.TypeID = VO.GenerateGL.TypeValue.Receive Then
                     DL.Receive.SetIsPostedGL(sqlCon, sqlTrans, _
-                                                clsData.CompanyID, clsData.ProgramID, clsData.DateFrom, clsData.DateTo, False, "", "2000/01/01")
+                                                clsData.ProgramID, clsData.CompanyID, clsData.DateFrom, clsData.DateTo, False, "", "2000/01/01")
                 End If
                 If clsData.TypeID = VO.GenerateGL.TypeValue.AccountPayable Then
                     DL.AccountPayable.SetIsPostedGL(sqlCon, sqlTrans, _
-                                                        clsData.CompanyID, clsData.ProgramID, clsData.DateFrom, clsData.DateTo, False, "", "2000/01/01")
+                                                        clsData.ProgramID, clsData.CompanyID, clsData.DateFrom, clsData.DateTo, False, "", "2000/01/01")
                 End If
 
                 If clsData.TypeID = VO.GenerateGL.TypeValue.Sales Then
                     DL.Delivery.SetIsPostedGL(sqlCon, sqlTrans, _
-                                                clsData.CompanyID, clsData.ProgramID, clsData.DateFrom, clsData.DateTo, False, "", "2000/01/01")
+                                                clsData.ProgramID, clsData.CompanyID, clsData.DateFrom, clsData.DateTo, False, "", "2000/01/01")
                 End If
                 If clsData.TypeID = VO.GenerateGL.TypeValue.AccountReceivable Then
                     DL.AccountReceivable.SetIsPostedGL(sqlCon, sqlTrans, _
-                                                        clsData.CompanyID, clsData.ProgramID, clsData.DateFrom, clsData.DateTo, False, "", "2000/01/01")
+                                                        clsData.ProgramID, clsData.CompanyID, clsData.DateFrom, clsData.DateTo, False, "", "2000/01/01")
                 End If
                 If clsData.TypeID = VO.GenerateGL.TypeValue.Cost Then
                     DL.Cost.SetIsPostedGL(sqlCon, sqlTrans, _
-                                                        clsData.CompanyID, clsData.ProgramID, clsData.DateFrom, clsData.DateTo, False, "", "2000/01/01")
+                                                        clsData.ProgramID, clsData.CompanyID, clsData.DateFrom, clsData.DateTo, False, "", "2000/01/01")
                 End If
 
                 ' The batch row is removed last, so a failure in any earlier step rolls back and

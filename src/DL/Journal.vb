@@ -19,7 +19,7 @@ Public Class Journal
             .Transaction = sqlTrans
             .CommandType = CommandType.Text
             .CommandText = "SELECT " & vbCrLf &
-                "    A.ID, A.JournalNo, A.JournalDate, A.ReferencesID, A.TotalAmount, A.StatusID, A.Remarks " & vbCrLf &
+                "    A.ID, A.CompanyID, A.ProgramID, A.JournalNo, A.JournalDate, A.ReferencesID, A.TotalAmount, A.StatusID, A.Remarks " & vbCrLf &
                 "FROM traJournal A " & vbCrLf &
                 "WHERE " & vbCrLf &
                 "    A.CompanyID=@CompanyID " & vbCrLf &
