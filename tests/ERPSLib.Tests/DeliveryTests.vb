@@ -21,7 +21,7 @@ Public Class DeliveryTests
     End Function
 
     ''' <summary>An approved contract for 50,000 kg at 2,000 with one line; returns the line's ID.</summary>
-    Private Shared Function ApprovedContractLine(strID As String) As String
+    Friend Shared Function ApprovedContractLine(strID As String) As String
         Using sqlCon As SqlConnection = Connect()
             Dim sqlTrans As SqlTransaction = sqlCon.BeginTransaction()
             DL.SalesContract.SaveData(sqlCon, sqlTrans, True, New VO.SalesContract With {.ID = strID, .ProgramID = 1, .CompanyID = 2, .SCNumber = strID, .SCDate = Today.AddDays(-30),
@@ -35,7 +35,7 @@ Public Class DeliveryTests
         Return strID & "-001"
     End Function
 
-    Private Shared Function NewDelivery(strSCDetailID As String, dtmDate As Date) As VO.Delivery
+    Friend Shared Function NewDelivery(strSCDetailID As String, dtmDate As Date) As VO.Delivery
         Return New VO.Delivery With {.ProgramID = 1, .CompanyID = 2, .SCID = strSCDetailID.Substring(0, strSCDetailID.Length - 4), .SCDetailID = strSCDetailID, .ReferencesID = "",
             .BPID = 1, .TransporterID = 2, .ItemID = 1, .CheckInDate = dtmDate.AddHours(8), .CheckOutDate = dtmDate.AddHours(9), .PaymentTerm = 1, .DueDate = dtmDate, .DONumber = "",
             .SPBNumber = "", .DriverName = "", .PlatNumber = "", .SegelNumber = "", .Specification = "", .Remarks = "", .ArrivalBrutto = 12000, .ArrivalTarra = 2000,

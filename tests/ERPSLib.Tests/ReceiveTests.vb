@@ -18,7 +18,7 @@ Public Class ReceiveTests
     End Sub
 
     ''' <summary>A receipt weighed in (brutto 12,000) and out (tarra 2,000), 10,000 net.</summary>
-    Private Shared Function WeighedReceipt(dtmDate As Date) As VO.Receive
+    Friend Shared Function WeighedReceipt(dtmDate As Date) As VO.Receive
         Dim clsData As New VO.Receive With {.ProgramID = 1, .CompanyID = 2, .BPID = 1, .ItemID = 1, .CheckInDate = dtmDate.AddHours(8), .CheckOutDate = dtmDate.AddHours(9),
             .PaymentTerm = 1, .DueDate = dtmDate, .ReferencesID = "", .DONumber = "DO1", .SPBNumber = "", .DriverName = "UJANG", .PlatNumber = "BK1234", .SegelNumber = "", .Specification = "",
             .Remarks = "", .ArrivalBrutto = 12000, .LogBy = "TESTER", .Process = VO.Save.Process.CheckIn, .Save = VO.Save.Action.SaveAsDraft}

@@ -21,7 +21,7 @@ INSERT INTO mstChartOfAccount (ID, Code, Name) VALUES (20, '4100', 'PENJUALAN TB
 
     Public Shared Sub UseJournalPost()
         ERPSLib.UI.usUserApp.JournalPost = New ERPSLib.VO.JournalPost With {.CoAofAccountPayable = 30, .CoAofPurchaseTax = 31, .CoAofPurchaseTaxPPH = 32,
-                                                                           .CoAofAccountReceivable = 40, .CoAofSalesTax = 41, .CoAofSalesTaxPPH = 42}
+                                                                           .CoAofAccountReceivable = 40, .CoAofSalesTax = 41, .CoAofSalesTaxPPH = 42, .LogBy = "TESTER"}
     End Sub
 
     ''' <summary>Debit and credit totals of every journal of a generate run.</summary>
