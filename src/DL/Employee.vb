@@ -669,12 +669,12 @@ Namespace DL
                 .Transaction = sqlTrans
                 .CommandType = CommandType.Text
 
-                .CommandText = "SELECT [ID]" & vbCrLf & _
+                .CommandText = "SELECT A.[ID]" & vbCrLf & _
                                         "      ,[EmployeeID]" & vbCrLf & _
                                         "      ,[Status]" & vbCrLf & _
                                         "      ,[StatusBy]" & vbCrLf & _
                                         "      ,[StatusDate]" & vbCrLf & _
-                                        "      ,[Remarks]" & vbCrLf & _
+                                        "      ,A.[Remarks]" & vbCrLf & _
                                         "FROM [dbo].[mstEmployeeStatus] A " & vbCrLf & _
                                         "INNER JOIN [dbo].[mstEmployee] B ON " & vbCrLf & _
                                         "      A.EmployeeID=B.ID " & vbCrLf & _

@@ -164,4 +164,55 @@ Public Class AccountingTests
         End Using
         Assert.Empty(BL.BukuBesar.ListData(2, 1, #3/1/2026#, #3/31/2026#, 10).Rows)
     End Sub
+
+    <Fact>
+    Public Sub Documents_ArePostedToHeadOffice_AndMarkedPostedAtTheLocation()
+        Dim dtmDay As Date = Today.AddDays(-150)
+        Dim clsReceipt As VO.Receive = ApprovedReceipt(dtmDay)
+        Dim clsPayable As VO.AccountPayable = NewPayable("PI", dtmDay, 25000000, clsReceipt.ID)
+        Dim strPayableID As String = BL.AccountPayable.SaveData(True, clsPayable)
+        Dim dbHO As New Database(True, db.Folder, "HO")
+        dbHO.Execute(TradeDatabase.ReferenceRows)
+        db.Use()
+
+        BL.Server.ServerDefault()
+        Dim dtReceive, dtReceiveStatus, dtPayable, dtPayableDet As DataTable
+        Using sqlCon As SqlConnection = ERPSLib.DL.SQL.OpenConnection()
+            dtReceive = BL.Receive.CollectDataForPost(sqlCon, Nothing, 1, 2, dtmDay, dtmDay, VO.PostData.SyncType.LocationToHO)
+            dtReceiveStatus = BL.Receive.CollectDataStatusForPost(sqlCon, Nothing, 1, 2, dtmDay, dtmDay, VO.PostData.SyncType.LocationToHO)
+            dtPayable = BL.AccountPayable.CollectDataForPost(sqlCon, Nothing, 1, 2, dtmDay, dtmDay, VO.PostData.SyncType.LocationToHO)
+            dtPayableDet = BL.AccountPayable.CollectDataDetForPost(sqlCon, Nothing, 1, 2, dtmDay, dtmDay, VO.PostData.SyncType.LocationToHO)
+        End Using
+        ERPSLib.BL.Server.SetServer(db.Folder, dbHO.Name, "", "")
+        Using sqlCon As SqlConnection = ERPSLib.DL.SQL.OpenConnection()
+            Dim sqlTrans As SqlTransaction = sqlCon.BeginTransaction()
+            BL.Receive.DeleteDataAllIsNotEditHO(sqlCon, sqlTrans, 1, 2, dtmDay, dtmDay)
+            For Each dr As DataRow In dtReceive.Rows
+                Dim clsData As VO.Receive = HeadOfficeCopyTests.ToVO("Receive", dr)
+                clsData.StatusHistory = dtReceiveStatus.Rows.Cast(Of DataRow)().Select(Function(r) CType(HeadOfficeCopyTests.ToVO("ReceiveStatus", r), VO.ReceiveStatus)).ToList()
+                BL.Receive.SaveDataAll(sqlCon, sqlTrans, clsData)
+            Next
+            BL.AccountPayable.DeleteDataAllIsNotEditHO(sqlCon, sqlTrans, 1, 2, dtmDay, dtmDay)
+            For Each dr As DataRow In dtPayable.Rows
+                Dim clsData As VO.AccountPayable = HeadOfficeCopyTests.ToVO("AccountPayable", dr)
+                clsData.Detail = dtPayableDet.Rows.Cast(Of DataRow)().Select(Function(r) CType(HeadOfficeCopyTests.ToVO("AccountPayableDet", r), VO.AccountPayableDet)).ToList()
+                BL.AccountPayable.SaveDataAll(sqlCon, sqlTrans, clsData)
+            Next
+            sqlTrans.Commit()
+        End Using
+        BL.Server.ServerDefault()
+        Using sqlCon As SqlConnection = ERPSLib.DL.SQL.OpenConnection()
+            Dim sqlTrans As SqlTransaction = sqlCon.BeginTransaction()
+            BL.Receive.SetIsPostedHO(sqlCon, sqlTrans, 1, 2, dtmDay, dtmDay, True)
+            BL.AccountPayable.SetIsPostedHO(sqlCon, sqlTrans, strPayableID, True)
+            Assert.Empty(BL.Receive.CollectDataForPost(sqlCon, sqlTrans, 1, 2, dtmDay, dtmDay, VO.PostData.SyncType.LocationToHO).Rows)
+            Assert.Empty(BL.AccountPayable.CollectDataForPost(sqlCon, sqlTrans, 1, 2, dtmDay, dtmDay, VO.PostData.SyncType.LocationToHO).Rows)
+            sqlTrans.Commit()
+        End Using
+
+        dbHO.Use()
+        Assert.Equal(5, BL.Receive.GetDetail(clsReceipt.ID).StatusID)
+        Assert.Equal(dtReceiveStatus.Rows.Count, BL.Receive.ListDataStatus(clsReceipt.ID).Rows.Count)
+        Assert.Equal(clsReceipt.ID, BL.AccountPayable.GetDetail(strPayableID).Detail.Single().PurchaseID)
+    End Sub
 End Class

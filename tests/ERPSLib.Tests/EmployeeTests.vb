@@ -83,6 +83,7 @@ Public Class EmployeeTests
         fx.Location.VPS = fx.HeadOffice.Folder
         fx.Location.Use()
         Assert.Single(Rows(BL.Employee.ListDataForPostData(Now.AddMinutes(-1)), strID))
+        Assert.Equal({"BARU"}, BL.Employee.ListDataStatusForPostData(Now.AddMinutes(-1)).Rows.Cast(Of DataRow)().Where(Function(dr) CStr(dr("EmployeeID")) = strID).Select(Function(dr) CStr(dr("Status"))))
         Assert.Equal(0D, fx.HeadOffice.Scalar("SELECT COUNT(ID) FROM mstEmployee WHERE ID='" & strID & "'"))
 
         clsData.EmployeeStatus.Add(New VO.EmployeeStatus With {.ID = strID & "-001", .EmployeeID = strID, .Status = "BARU", .StatusBy = "TESTER", .StatusDate = Now, .Remarks = ""})

@@ -24,7 +24,7 @@ Public Class HeadOfficeCopyTests
     End Function
 
     ''' <summary>The master's VO with every column of the row that it has a property for.</summary>
-    Private Shared Function ToVO(strClass As String, dr As DataRow) As Object
+    Friend Shared Function ToVO(strClass As String, dr As DataRow) As Object
         Dim clsData As Object = Activator.CreateInstance(GetType(VO.UOM).Assembly.GetType("ERPSLib.VO." & strClass))
         For Each dc As DataColumn In dr.Table.Columns
             Dim p As PropertyInfo = clsData.GetType().GetProperty(dc.ColumnName)

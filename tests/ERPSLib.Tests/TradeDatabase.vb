@@ -6,8 +6,7 @@
 Public Class TradeDatabase
     Inherits Database
 
-    Public Sub New()
-        Execute("INSERT INTO mstCompany (ID, Name, CompanyInitial) VALUES (2, 'PT SAWIT JAYA', 'SJ')
+    Public Const ReferenceRows As String = "INSERT INTO mstCompany (ID, Name, CompanyInitial) VALUES (2, 'PT SAWIT JAYA', 'SJ')
 INSERT INTO mstProgram (ID, Name) VALUES (1, 'SAWIT')
 INSERT INTO mstBusinessPartner (ID, Code, Name) VALUES (1, 'BP01', 'KUD MAKMUR')
 INSERT INTO mstBusinessPartner (ID, Code, Name) VALUES (2, 'TR01', 'ANGKUTAN CEPAT')
@@ -15,7 +14,10 @@ INSERT INTO mstUOM (ID, Code, Name, StatusID) VALUES (1, 'KG', 'KILOGRAM', 1)
 INSERT INTO mstPaymentTerm (ID, Name, StatusID) VALUES (1, '30 HARI', 1)
 INSERT INTO mstItem (ID, Code, Name, UomID, CoAIDReceive, CoAIDSales, StatusID) VALUES (1, 'TBS', 'TANDAN BUAH SEGAR', 1, 10, 20, 1)
 INSERT INTO mstChartOfAccount (ID, Code, Name) VALUES (10, '5100', 'PEMBELIAN TBS')
-INSERT INTO mstChartOfAccount (ID, Code, Name) VALUES (20, '4100', 'PENJUALAN TBS')")
+INSERT INTO mstChartOfAccount (ID, Code, Name) VALUES (20, '4100', 'PENJUALAN TBS')"
+
+    Public Sub New()
+        Execute(ReferenceRows)
         UseJournalPost()
     End Sub
 
