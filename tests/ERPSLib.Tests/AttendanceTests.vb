@@ -61,6 +61,26 @@ Public Class AttendanceTests
 
         BL.EmployeeAttendance.CalculateAttendance(1, 2, arrIDs.ToList(), New List(Of Date) From {dtmDay1, dtmDay2})
         Assert.Equal(4, BL.EmployeeAttendance.ListData(2, 1, dtmDay1, dtmDay2).Rows.Count)
+
+        Dim dtPost As DataTable
+        BL.Server.ServerDefault()
+        Using sqlCon As SqlConnection = ERPSLib.DL.SQL.OpenConnection()
+            dtPost = BL.EmployeeAttendance.CollectDataForPost(sqlCon, Nothing, 1, 2, dtmDay1, dtmDay2, VO.PostData.SyncType.LocationToHO)
+        End Using
+        BL.Server.ServerVPS()
+        Using sqlCon As SqlConnection = ERPSLib.DL.SQL.OpenConnection()
+            Dim sqlTrans As SqlTransaction = sqlCon.BeginTransaction()
+            For Each dr As DataRow In dtPost.Rows
+                BL.EmployeeAttendance.SaveDataAll(sqlCon, sqlTrans, HeadOfficeCopyTests.ToVO("EmployeeAttendance", dr))
+            Next
+            sqlTrans.Commit()
+        End Using
+        Assert.Equal(4D, fx.HeadOffice.Scalar("SELECT COUNT(ID) FROM traEmployeeAttendance"))
+        BL.Server.ServerDefault()
+        Using sqlCon As SqlConnection = ERPSLib.DL.SQL.OpenConnection()
+            BL.EmployeeAttendance.SetIsPostedHO(sqlCon, Nothing, 1, 2, dtmDay1, dtmDay2, True)
+            Assert.Empty(BL.EmployeeAttendance.CollectDataForPost(sqlCon, Nothing, 1, 2, dtmDay1, dtmDay2, VO.PostData.SyncType.LocationToHO).Rows)
+        End Using
     End Sub
 
     <Fact>
