@@ -11,7 +11,7 @@ Public Class HeadOfficeCopyTests
 
     Private ReadOnly db As Database
     Private Shared ReadOnly arrMasters() As String = {"Program", "Status", "UOM", "Gender", "BloodType", "MaritalStatus", "Nationality", "Religion",
-                                                      "SalaryType", "PaymentTerm", "PaymentReferences", "PaymentType", "ChartOfAccountType", "CheckType"}
+                                                      "SalaryType", "PaymentTerm", "PaymentReferences", "PaymentType", "ChartOfAccountType", "CheckType", "Item"}
 
     Public Sub New(db As Database)
         Me.db = db
@@ -39,6 +39,7 @@ Public Class HeadOfficeCopyTests
         BL.MaritalStatus.SaveData(True, New VO.MaritalStatus With {.Name = "KAWIN", .StatusID = VO.Status.Values.Active, .LogBy = "TESTER"})
         BL.UOM.SaveData(True, New VO.UOM With {.Code = "KG", .Name = "KILOGRAM", .StatusID = VO.Status.Values.Active, .LogBy = "TESTER"})
         BL.Program.DeleteData(BL.Program.SaveData(True, New VO.Program With {.Name = "KARET", .LogBy = "TESTER"}))
+        BL.Item.SaveData(True, New VO.Item With {.Code = "", .Name = "TBS", .UomID = 1, .StatusID = VO.Status.Values.Active, .Remarks = "", .LogBy = "TESTER"})
         db.Execute("INSERT INTO mstCheckType (ID, Initial, Name, StatusID) VALUES (1, 'I', 'MASUK', 1)")
 
         Dim dbHO As New Database(True, db.Folder, "HO")
