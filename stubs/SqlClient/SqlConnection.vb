@@ -110,12 +110,8 @@ Namespace System.Data.SqlClient
             Return Pending
         End Function
 
-        Public Shadows Function CreateCommand() As SqlCommand
-            Return New SqlCommand With {.Connection = Me}
-        End Function
-
         Protected Overrides Function CreateDbCommand() As DbCommand
-            Return CreateCommand()
+            Return New SqlCommand With {.Connection = Me}
         End Function
 
         Protected Overrides Sub Dispose(disposing As Boolean)
