@@ -89,6 +89,7 @@ Public Class CheckInOutMachine
                                      ByVal dtmDateTo As Date) As Boolean
 
         PostData = False
+        Server.ServerDefault()
         Using sqlCon As SqlConnection = OpenConnection()
             Dim sqlTransaction As SqlTransaction
             sqlTransaction = sqlCon.BeginTransaction()

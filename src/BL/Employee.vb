@@ -295,8 +295,18 @@ Public Class Employee
             Try
                 Dim dtbAll As DataTable
                 dtbAll = DL.Employee.ListData(sqlCon, sqlTrans)
+                For Each drwRow As DataRow In dtbAll.Rows
+                    If Not DL.SolutionX100C.DataExistsAttendance(sqlCon, sqlTrans, drwRow("ID")) Then
+                        Dim clsData As New VO.Employee
+                        clsData.ID = drwRow("ID")
+                        clsData.UserIDAttendanceMachine = drwRow("UserIDAttendanceMachine")
+                        clsData.FullName = drwRow("FullName")
+                        DL.SolutionX100C.SaveDataAttendance(sqlCon, sqlTrans, True, clsData)
+                    End If
+                Next
 
                 sqlTrans.Commit()
+                bolSuccess = True
             Catch ex As Exception
                 sqlTrans.Rollback()
                 Throw ex
@@ -506,7 +516,7 @@ Public Class Employee
 
                 For Each drwRow As DataRow In dtbEmployeeStatus.Rows
                     'Cek Data sudah ada..
-                    If DL.Employee.DataExists(sqlCon, sqlTrans, drwRow("EmployeeID")) Then
+                    If DL.Employee.DataExistsStatus(sqlCon, sqlTrans, drwRow("ID")) Then
                         'kosong
                     Else
                         'Save ke Table EmployeeStatus

@@ -79,8 +79,8 @@ Public Class EmployeeSchedule
             If clsData.ID.Trim = "" Then clsData.ID = GetNewID(sqlCon, sqlTrans, clsData.TransactionDate, clsData.CompanyID, clsData.ProgramID)
             If clsData.TransactionNumber.Trim = "" Then clsData.TransactionNumber = clsData.ID
         Else
-            Call DL.EmployeeSchedule.DeleteDataDetail(sqlCon, sqlTrans, clsData.ID)
             dtbData = DL.EmployeeSchedule.ListDataDetail(sqlCon, sqlTrans, clsData.ID)
+            Call DL.EmployeeSchedule.DeleteDataDetail(sqlCon, sqlTrans, clsData.ID)
             Dim clsDet As VO.EmployeeScheduleDet
             Dim drRow As DataRow
             For Each drRow In dtbData.Rows

@@ -11,8 +11,7 @@ Public Class SolutionX100C
     End Function
 
     Public Shared Sub DeleteDataAllBioTemplate(ByRef sqlCon As SqlClient.SqlConnection, ByRef sqlTrans As SqlClient.SqlTransaction)
-        ' Clearing goes through DL.Employee, while listing and saving go through DL.SolutionX100C.
-        DL.Employee.DeleteDataAllBioTemplate(sqlCon, sqlTrans)
+        DL.SolutionX100C.DeleteDataAllBioTemplate(sqlCon, sqlTrans)
     End Sub
 
     Public Shared Sub SaveDataAllBioTemplate(ByRef sqlCon As SqlClient.SqlConnection, ByRef sqlTrans As SqlClient.SqlTransaction, clsData As VO.BioTemplate)

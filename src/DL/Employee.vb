@@ -790,6 +790,41 @@ Namespace DL
 
             Return intResult
         End Function
+
+        Public Shared Function DataExistsStatus(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, ByVal strID As String) As Boolean
+            Dim sqlCmd As New SqlClient.SqlCommand
+            Dim sqlDR As SqlClient.SqlDataReader = Nothing
+            Dim bolResult As Boolean = False
+
+            Try
+                With sqlCmd
+                    .Connection = sqlCon
+                    .Transaction = sqlTrans
+
+                    .CommandText = "SELECT TOP 1" + vbCrLf + _
+                                        "	ID" + vbCrLf + _
+                                        "FROM mstEmployeeStatus" + vbCrLf + _
+                                        "WHERE " + vbCrLf + _
+                                        "	ID=@ID" + vbCrLf
+
+                    .Parameters.Add("@ID", SqlDbType.VarChar, 100).Value = strID
+
+                    sqlDR = SQL.ExecuteReader(sqlCon, sqlCmd, 300)
+                    With sqlDR
+                        If .HasRows Then
+                            .Read()
+                            bolResult = True
+                        End If
+                    End With
+                End With
+            Catch ex As Exception
+                Throw ex
+            Finally
+                If sqlDR IsNot Nothing Then sqlDR.Close()
+            End Try
+
+            Return bolResult
+        End Function
 #End Region
 
 #Region "Class Employee "

@@ -210,6 +210,21 @@ Namespace DL
             Return SQL.QueryDataTable(sqlComm, sqlTrans, 300)
         End Function
 
+        Shared Sub DeleteDataAllBioTemplate(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction)
+            Dim sqlComm As New SqlCommand
+            With sqlComm
+                .Connection = sqlCon
+                .Transaction = sqlTrans
+                .CommandText = "DELETE " + VO.DefaultServer.DatabaseAttendanceMachine + ".dbo.Biotemplate" + vbCrLf
+            End With
+
+            Try
+                SQL.ExecuteNonQuery(sqlComm, sqlTrans)
+            Catch ex As SqlException
+                Throw ex
+            End Try
+        End Sub
+
         Shared Sub SaveDataBioTemplate(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction,
                     ByVal bolNew As Boolean, ByVal clsData As VO.BioTemplate)
             Dim sqlComm As New SqlCommand

@@ -42,9 +42,8 @@ Public Class AttendanceTests
         Next
         Punch(arrIDs(0), dtmDay2.AddDays(1).AddHours(8), "I")
 
-        BL.Server.ServerDefault()
+        BL.Employee.ListDataHO()
         Assert.True(BL.CheckInOutMachine.PostData(dtmDay1, dtmDay2))
-        BL.Server.ServerDefault()
         BL.CheckInOutMachine.PostData(dtmDay1, dtmDay2)
         Dim dtPunches As DataTable = BL.CheckInOutMachine.ListData(2, 1, dtmDay1, dtmDay2)
         Assert.Equal(8, dtPunches.Rows.Count)
@@ -139,6 +138,20 @@ Public Class AttendanceTests
     End Sub
 
     <Fact>
+    Public Sub Schedule_EditedWithoutAnEmployee_ReopensHisEarlierPeriod()
+        Dim strEmployeeID As String = BL.Employee.SaveData(True, HeadOfficeAndLocation.NewEmployee("FAJAR"))
+        Dim strEarlierID As String = BL.EmployeeSchedule.SaveData(True, NewSchedule(strEmployeeID))
+        Dim clsLater As VO.EmployeeSchedule = NewSchedule(strEmployeeID)
+        clsLater.Detail(0).PeriodFrom = dtmDay2
+        BL.EmployeeSchedule.SaveData(True, clsLater)
+        Assert.Equal(dtmDay1, CDate(BL.EmployeeSchedule.ListDataDetail(strEarlierID).Rows(0)("PeriodTo")))
+
+        clsLater.Detail.Clear()
+        BL.EmployeeSchedule.SaveData(False, clsLater)
+        Assert.Equal(#1/1/3000#, CDate(BL.EmployeeSchedule.ListDataDetail(strEarlierID).Rows(0)("PeriodTo")))
+    End Sub
+
+    <Fact>
     Public Sub CompanyCalender_IsSavedOncePerMonth_EditedAndDeleted()
         Dim clsData As New VO.CompanyCalender With {.CompanyID = 2, .ProgramID = 1, .Period = #3/1/2026#, .StatusID = VO.Status.Values.Draft, .Remarks = "", .LogBy = "TESTER"}
         clsData.Detail.Add(New VO.CompanyCalenderDet With {.OperationalDate = #3/2/2026#, .DayIndex = 1, .WorkingHours = 8, .Remarks = ""})
@@ -184,5 +197,15 @@ Public Class AttendanceTests
             sqlTrans.Commit()
         End Using
         Assert.Equal("XYZ", CStr(fx.Location.Scalar("SELECT Template_Data FROM solution_x100c.dbo.Biotemplate WHERE user_pin='P7'")))
+
+        Dim strEmployeeID As String = BL.Employee.SaveData(True, HeadOfficeAndLocation.NewEmployee("GITA"))
+        BL.Server.ServerDefault()
+        Using sqlCon As SqlConnection = ERPSLib.DL.SQL.OpenConnection()
+            Dim sqlTrans As SqlTransaction = sqlCon.BeginTransaction()
+            BL.SolutionX100C.DeleteDataAllBioTemplate(sqlCon, sqlTrans)
+            sqlTrans.Commit()
+        End Using
+        Assert.Equal(0D, fx.Location.Scalar("SELECT COUNT(ID) FROM solution_x100c.dbo.Biotemplate"))
+        Assert.Equal(1D, fx.Location.Scalar("SELECT COUNT(ID) FROM mstEmployee WHERE ID='" & strEmployeeID & "'"))
     End Sub
 End Class

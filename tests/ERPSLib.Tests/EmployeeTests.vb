@@ -71,7 +71,12 @@ Public Class EmployeeTests
         BL.Employee.SyncDataHOToLocation()
         Assert.Equal("SITI", CStr(Rows(BL.Employee.ListData(), strID).Single()("FullName")))
         Assert.Equal("ABC", CStr(fx.Location.Scalar("SELECT Template_Data FROM solution_x100c.dbo.Biotemplate WHERE user_pin='" & strID & "'")))
-        Assert.False(BL.Employee.SyncDataAbsensi())
+        BL.Employee.SyncDataHOToLocation()
+        Assert.Equal({"BARU", "SETUP GAJI"}, BL.Employee.ListDataStatus(strID).Rows.Cast(Of DataRow)().Select(Function(dr) CStr(dr("Status"))))
+
+        fx.Location.Execute("DELETE solution_x100c.dbo.USERINFO WHERE BADGENUMBER='" & strID & "'")
+        Assert.True(BL.Employee.SyncDataAbsensi())
+        Assert.Equal("SITI", CStr(fx.Location.Scalar("SELECT NAME FROM solution_x100c.dbo.USERINFO WHERE BADGENUMBER='" & strID & "'")))
     End Sub
 
     <Fact>
