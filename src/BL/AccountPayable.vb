@@ -65,6 +65,8 @@ Public Class AccountPayable
                             DL.Delivery.CalculateTotalUsedDownPaymentTransporter(sqlCon, sqlTrans, dr("PurchaseID"))
                         ElseIf clsData.Modules.Trim = "TI" Then
                             DL.Delivery.CalculateTotalUsedReceivePaymentTransporter(sqlCon, sqlTrans, dr("PurchaseID"))
+                        ElseIf clsData.Modules.Trim = "FDP" Then
+                            DL.Receive.CalculateTotalUsedDownPaymentFee(sqlCon, sqlTrans, dr("PurchaseID"))
                         ElseIf clsData.Modules.Trim = "FI" Then
                             DL.Receive.CalculateTotalUsedReceivePaymentFee(sqlCon, sqlTrans, dr("PurchaseID"))
                         End If
@@ -223,12 +225,15 @@ Public Class AccountPayable
                         If clsData.Modules.Trim = "PB" Then
                             DL.BusinessPartnerAPBalance.CalculateTotalUsed(sqlCon, sqlTrans, dr("PurchaseID"))
                         ElseIf clsData.Modules.Trim = "PDP" Then
+                            DL.Receive.CalculateTotalUsedDownPayment(sqlCon, sqlTrans, dr("PurchaseID"))
                         ElseIf clsData.Modules.Trim = "PI" Then
                             DL.Receive.CalculateTotalUsedReceivePayment(sqlCon, sqlTrans, dr("PurchaseID"))
                         ElseIf clsData.Modules.Trim = "TDP" Then
                             DL.Delivery.CalculateTotalUsedDownPaymentTransporter(sqlCon, sqlTrans, dr("PurchaseID"))
                         ElseIf clsData.Modules.Trim = "TI" Then
                             DL.Delivery.CalculateTotalUsedReceivePaymentTransporter(sqlCon, sqlTrans, dr("PurchaseID"))
+                        ElseIf clsData.Modules.Trim = "FDP" Then
+                            DL.Receive.CalculateTotalUsedDownPaymentFee(sqlCon, sqlTrans, dr("PurchaseID"))
                         ElseIf clsData.Modules.Trim = "FI" Then
                             DL.Receive.CalculateTotalUsedReceivePaymentFee(sqlCon, sqlTrans, dr("PurchaseID"))
                         End If
@@ -363,6 +368,7 @@ Public Class AccountPayable
                     If strModules.Trim = "PB" Then
                         DL.BusinessPartnerAPBalance.CalculateTotalUsed(sqlCon, sqlTrans, dr("PurchaseID"))
                     ElseIf strModules.Trim = "PDP" Then
+                        DL.Receive.CalculateTotalUsedDownPayment(sqlCon, sqlTrans, dr("PurchaseID"))
                     ElseIf strModules.Trim = "PI" Then
                         DL.Receive.CalculateTotalUsedReceivePayment(sqlCon, sqlTrans, dr("PurchaseID"))
                     ElseIf strModules.Trim = "TDP" Then

@@ -47,9 +47,17 @@ Public Class Journal
         Return clsData.ID
     End Function
 
+    ''' <summary>
+    ''' Approving writes each line of the journal to the ledger, with the journal's ID as its reference.
+    ''' </summary>
     Public Shared Sub Approve(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, ByVal strID As String, ByVal strRemarks As String)
         DL.Journal.Approve(sqlCon, sqlTrans, strID)
         SaveDataStatus(sqlCon, sqlTrans, strID, "APPROVE", UI.usUserApp.UserID, strRemarks)
+        For Each drwRow As DataRow In DL.Journal.ListDataDetail(sqlCon, sqlTrans, strID).Rows
+            BukuBesar.SaveData(sqlCon, sqlTrans, New VO.BukuBesar With {.CompanyID = drwRow("CompanyID"), .ProgramID = drwRow("ProgramID"),
+                .TransactionDate = drwRow("JournalDate"), .CoAID = drwRow("CoAID"), .DebitAmount = drwRow("DebitAmount"),
+                .CreditAmount = drwRow("CreditAmount"), .Remarks = drwRow("Remarks"), .ReferencesID = strID, .LogBy = UI.usUserApp.UserID})
+        Next
     End Sub
 
     Private Shared Sub SaveDataStatus(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, ByVal strJournalID As String,

@@ -2027,7 +2027,7 @@ Public Class Delivery
                            "   SUM(A.TotalDPP) AS TotalDPP, SUM(A.TotalPPN) AS TotalPPN, SUM(A.TotalPPH) AS TotalPPH, SUM(A.RoundingManual) AS RoundingManual, " & vbCrLf & _
                            "   SUM(A.TotalDPPTransporter) AS TotalDPPTransporter, SUM(A.TotalPPNTransporter) AS TotalPPNTransporter, SUM(A.TotalPPHTransporter) AS TotalPPHTransporter, " & vbCrLf & _
                            "   SUM(A.RoundingManualTransporter) AS RoundingManualTransporter, SUM(A.TotalDownPayment) AS TotalDownPayment, SUM(A.TotalDownPaymentTransporter) AS TotalDownPaymentTransporter, " & vbCrLf & _
-                           "   SUM(A.TotalPayment) AS TotalPayment, SUM(A.TotalPaymentTransporter) AS TotalPaymentTransporter, MI.CoAIDSales, COA.Name AS CoANameSales, A.TotalPriceDeduction " & vbCrLf & _
+                           "   SUM(A.TotalPayment) AS TotalPayment, SUM(A.TotalPaymentTransporter) AS TotalPaymentTransporter, MI.CoAIDSales, COA.Name AS CoANameSales, SUM(A.TotalPriceDeduction) AS TotalPriceDeduction " & vbCrLf & _
                            "FROM traDelivery A" & vbCrLf & _
                            "INNER JOIN mstCompany MC ON " & vbCrLf & _
                            "   A.CompanyID=MC.ID " & vbCrLf & _
@@ -2044,7 +2044,7 @@ Public Class Delivery
                            "   And A.ApprovedBy<>'' " & vbCrLf & _
                            "   AND A.CheckInDate>=@DateFrom AND A.CheckInDate<=@DateTo " & vbCrLf & _
                            "GROUP BY " & vbCrLf & _
-                           "	A.ProgramID, MP.Name, A.CompanyID, MC.Name, CONVERT(DATE,A.CheckInDate), MI.CoAIDSales, COA.Name, A.TotalPriceDeduction " & vbCrLf
+                           "	A.ProgramID, MP.Name, A.CompanyID, MC.Name, CONVERT(DATE,A.CheckInDate), MI.CoAIDSales, COA.Name " & vbCrLf
             .Parameters.Add("@ProgramID", SqlDbType.Int).Value = intProgramID
             .Parameters.Add("@CompanyID", SqlDbType.Int).Value = intCompanyID
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom.Date

@@ -34,6 +34,27 @@ Public Class Journal
     End Function
 
     ''' <summary>
+    ''' The journal's lines, each with the journal's company, program and date.
+    ''' </summary>
+    Public Shared Function ListDataDetail(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, ByVal strJournalID As String) As DataTable
+        Dim cmd As New SqlCommand
+        With cmd
+            .Connection = sqlCon
+            .Transaction = sqlTrans
+            .CommandType = CommandType.Text
+            .CommandText = "SELECT " & vbCrLf &
+                "    A.CompanyID, A.ProgramID, A.JournalDate, B.CoAID, B.DebitAmount, B.CreditAmount, B.Remarks " & vbCrLf &
+                "FROM traJournal A " & vbCrLf &
+                "INNER JOIN traJournalDet B ON A.ID=B.JournalID " & vbCrLf &
+                "WHERE " & vbCrLf &
+                "    A.ID=@ID " & vbCrLf &
+                "ORDER BY B.ID " & vbCrLf
+            .Parameters.Add("@ID", SqlDbType.VarChar, 100).Value = strJournalID
+        End With
+        Return SQL.QueryDataTable(cmd, sqlTrans, 300)
+    End Function
+
+    ''' <summary>
     ''' A new row takes @LogBy as CreatedBy and LogBy; an edit counts up LogInc.
     ''' </summary>
     Public Shared Sub SaveData(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, ByVal bolNew As Boolean, ByVal clsData As VO.Journal)

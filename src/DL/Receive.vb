@@ -2188,7 +2188,7 @@ Public Class Receive
             .CommandText = "UPDATE traReceive SET " & vbCrLf & _
                            "   IsEditHO=@Value " & vbCrLf & _
                            "WHERE " & vbCrLf & _
-                           "	IsPostedHO<>@Value " & vbCrLf & _
+                           "	IsEditHO<>@Value " & vbCrLf & _
                            "	AND ProgramID=@ProgramID " & vbCrLf & _
                            "	AND CompanyID=@CompanyID " & vbCrLf & _
                            "	AND CheckInDate>=@DateFrom AND CheckInDate<=@DateTo " & vbCrLf

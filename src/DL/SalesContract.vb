@@ -1322,7 +1322,7 @@ WHERE
    SCID=@SCID  
 "
 
-            .Parameters.Add("@SCID ", SqlDbType.VarChar, 100).Value = strSCID
+            .Parameters.Add("@SCID", SqlDbType.VarChar, 100).Value = strSCID
 
         End With
 

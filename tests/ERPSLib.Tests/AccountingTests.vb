@@ -94,6 +94,26 @@ Public Class AccountingTests
     End Sub
 
     <Fact>
+    Public Sub DownPaymentPayables_MovedToAnotherReceiptOrDeleted_ReleaseTheReceiptTheyClaimed()
+        Dim arrReceipts() As String = {ReceiveTests.WeighedReceipt(Today.AddDays(-70)).ID, ReceiveTests.WeighedReceipt(Today.AddDays(-70)).ID}
+        For Each strModules In {"PDP", "FDP"}
+            Dim strColumn As String = If(strModules = "PDP", "TotalDownPayment", "TotalDownPaymentFee")
+            Dim Claimed = Function(intReceipt As Integer) CDec(db.Scalar("SELECT " & strColumn & " FROM traReceive WHERE ID='" & arrReceipts(intReceipt) & "'"))
+            Dim clsData As VO.AccountPayable = NewPayable(strModules, Today.AddDays(-69), 1000000, arrReceipts(0))
+            Dim strID As String = BL.AccountPayable.SaveData(True, clsData)
+            Assert.Equal(1000000D, Claimed(0))
+            clsData.Detail(0).PurchaseID = arrReceipts(1)
+            BL.AccountPayable.SaveDataReceiveVer1(False, clsData)
+            Assert.Equal(0D, Claimed(0))
+            clsData.Detail(0).PurchaseID = arrReceipts(0)
+            BL.AccountPayable.SaveData(False, clsData)
+            Assert.Equal({1000000D, 0D}, {Claimed(0), Claimed(1)})
+            BL.AccountPayable.DeleteData(strID, strModules, "")
+            Assert.Equal(0D, Claimed(0))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub GenerateJournal_ForEveryType_BalancesMarksPostedRefusesARerun_AndCancelUndoesIt()
         Dim dtmDay As Date = Today.AddDays(-100)
         Dim clsReceipt As VO.Receive = ApprovedReceipt(dtmDay)
@@ -124,6 +144,9 @@ Public Class AccountingTests
             Assert.Equal(arrAmounts(i), CDec(dtJournal.Rows.Cast(Of DataRow)().Single()("Debit")))
             Assert.Equal(arrAmounts(i), CDec(dtJournal.Rows(0)("Credit")))
         Next
+        Dim dtLedger As DataTable = BL.BukuBesar.ListData(2, 1, dtmDay, dtmDay)
+        Assert.Equal(arrAmounts.Sum(), dtLedger.Rows.Cast(Of DataRow)().Sum(Function(dr) CDec(dr("DebitAmount"))))
+        Assert.Equal(arrAmounts.Sum(), dtLedger.Rows.Cast(Of DataRow)().Sum(Function(dr) CDec(dr("CreditAmount"))))
         Assert.True(BL.Receive.GetDetail(clsReceipt.ID).IsPostedGL)
         Assert.True(BL.Delivery.GetDetail(strDeliveryID).IsPostedGL)
         Assert.True(BL.AccountPayable.GetDetail(strPayableID).IsPostedGL)
@@ -144,6 +167,7 @@ Public Class AccountingTests
         Assert.Equal(0D, db.Scalar("SELECT COUNT(ID) FROM traAccountReceivable WHERE IsPostedGL=1 OR JournalID<>''"))
         Assert.Equal(0D, db.Scalar("SELECT COUNT(ID) FROM traCost WHERE IsPostedGL=1"))
         Assert.Empty(BL.GenerateGL.ListData(2, 1, VO.GenerateGL.TypeValue.All, dtmDay, dtmDay).Rows)
+        Assert.Empty(BL.BukuBesar.ListData(2, 1, dtmDay, dtmDay).Rows)
     End Sub
 
     <Fact>

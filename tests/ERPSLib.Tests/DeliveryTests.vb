@@ -60,6 +60,9 @@ Public Class DeliveryTests
             DL.SalesContract.DeleteData(sqlCon, Nothing, "SC-A")
             Assert.True(DL.SalesContract.IsDeleted(sqlCon, Nothing, "SC-A"))
             Assert.Equal(strLineID, CStr(DL.SalesContract.ListDataDetail(sqlCon, Nothing, "SC-A").Rows(0)("ID")))
+            DL.SalesContract.SaveDataStatus(sqlCon, Nothing, New VO.SalesContractStatus With {.ID = "SC-A-001", .SCID = "SC-A", .Status = "HAPUS", .StatusBy = "TESTER", .StatusDate = Now, .Remarks = ""})
+            DL.SalesContract.DeleteDataStatus(sqlCon, Nothing, "SC-A")
+            Assert.Empty(DL.SalesContract.ListDataStatus(sqlCon, Nothing, "SC-A").Rows)
         End Using
     End Sub
 
@@ -99,6 +102,7 @@ Public Class DeliveryTests
         Dim lstIDs As New List(Of String)
         For i = 1 To 2
             Dim clsData As VO.Delivery = NewDelivery(strLineID, dtmDate)
+            clsData.TotalPriceDeduction = 1000000
             clsData.Save = VO.Save.Action.SaveAndSubmit
             lstIDs.Add(BL.Delivery.SaveData(True, clsData))
             BL.Delivery.Approve(lstIDs.Last(), "")
@@ -112,7 +116,7 @@ Public Class DeliveryTests
         Dim dtJournal As DataTable = db.JournalTotals("GEN-DO")
         Assert.Single(dtJournal.Rows)
         Assert.Equal(CDec(dtJournal.Rows(0)("Debit")), CDec(dtJournal.Rows(0)("Credit")))
-        Assert.Equal(2D * (20000000D + 2200000D), CDec(dtJournal.Rows(0)("Debit")))
+        Assert.Equal(2D * (20000000D - 1000000D + 2200000D), CDec(dtJournal.Rows(0)("Debit")))
         Assert.True(BL.Delivery.GetDetail(lstIDs(0)).IsPostedGL)
         Assert.Contains("generate jurnal", Assert.ThrowsAny(Of Exception)(Function() BL.Delivery.Unapprove(lstIDs(1), "")).Message)
     End Sub

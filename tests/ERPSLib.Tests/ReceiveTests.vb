@@ -84,6 +84,19 @@ Public Class ReceiveTests
     End Sub
 
     <Fact>
+    Public Sub SetIsEditHO_FlagsAndClearsTheReceiptsOfTheRange()
+        Dim dtmDay As Date = Today.AddDays(-6)
+        Dim clsData As VO.Receive = WeighedReceipt(dtmDay)
+        BL.Server.ServerDefault()
+        Using sqlCon As SqlConnection = ERPSLib.DL.SQL.OpenConnection()
+            For Each bolValue In {True, False}
+                BL.Receive.SetIsEditHO(sqlCon, Nothing, 1, 2, dtmDay, dtmDay, bolValue)
+                Assert.Equal(bolValue, DL.Receive.IsEditHO(sqlCon, Nothing, clsData.ID))
+            Next
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub GenerateJournal_WritesOneBalancedJournalPerDate_AndMarksTheReceiptsPosted()
         db.Execute("INSERT INTO mstBusinessPartnerIncentive (ID, BPID, ItemID, DateFrom, DateTo, Incentive, PPN, PPH) VALUES ('I1', 1, 1, '2000-01-01', '3000-01-01', 100, 11, 2)")
         Dim dtmFrom As Date = Today.AddDays(-20)
