@@ -392,7 +392,7 @@ Public Class ChartOfAccountGroup
             .CommandText = "INSERT INTO mstChartOfAccountGroup " & vbCrLf & _
                                "    (ID, Name, AliasName, COAType, StatusID, CreatedBy, CreatedDate, LogBy, LogDate, LogInc)   " & vbCrLf & _
                                "VALUES " & vbCrLf & _
-                               "    (@ID, @Name, @AliasName, @COAType, @StatusID, @LogBy, @CreatedDate, @LogBy, @LogDate, @LogInc)  " & vbCrLf
+                               "    (@ID, @Name, @AliasName, @COAType, @StatusID, @CreatedBy, @CreatedDate, @LogBy, @LogDate, @LogInc)  " & vbCrLf
 
             'Setting Value untuk masing-masing parameter.
             .Parameters.Add("@ID", SqlDbType.Int).Value = clsData.ID 'PK

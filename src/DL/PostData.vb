@@ -192,12 +192,12 @@ Public Class PostData
 			With sqlCmd
 				.Connection = sqlCon
 				.Transaction = sqlTrans
-				' TOP 1 without ORDER BY returns whichever matching row the server reads first.
 				.CommandText = "SELECT TOP 1 " & vbCrLf &
 							   "   ID=ISNULL(RIGHT(ID,3),0) " & vbCrLf &
 							   "FROM sysPostData " & vbCrLf &
 							   "WHERE  " & vbCrLf &
-							   "   LEFT(ID,@Length)=@ID " & vbCrLf
+							   "   LEFT(ID,@Length)=@ID " & vbCrLf &
+							   "ORDER BY ID DESC " & vbCrLf
 				' The column's prefix is cut to the length of strID, so strID must be the whole
 				' prefix including its separator.
 				.Parameters.Add("@Length", SqlDbType.Int).Value = Len(strID)

@@ -175,7 +175,8 @@ Public Class AttendanceTests
         Assert.Equal(Format(Now, "yyMMdd") & "-01-02-039-001", strID)
         Assert.Equal(39, BL.PostData.GetDetail(strID).ModuleID)
         Assert.Equal(Format(Now, "yyMMdd") & "-01-02-039-002", BL.PostData.SaveData(True, New VO.PostData With {.ProgramID = 1, .CompanyID = 2, .ModuleID = 39, .PostDate = Today, .LogBy = "TESTER"}))
-        Assert.Equal(2, BL.PostData.ListData().Rows.Count)
+        Assert.Equal(Format(Now, "yyMMdd") & "-01-02-039-003", BL.PostData.SaveData(True, New VO.PostData With {.ProgramID = 1, .CompanyID = 2, .ModuleID = 39, .PostDate = Today, .LogBy = "TESTER"}))
+        Assert.Equal(3, BL.PostData.ListData().Rows.Count)
     End Sub
 
     <Fact>

@@ -41,6 +41,13 @@ Public Class HeadOfficeCopyTests
         BL.Program.DeleteData(BL.Program.SaveData(True, New VO.Program With {.Name = "KARET", .LogBy = "TESTER"}))
         BL.Item.SaveData(True, New VO.Item With {.Code = "", .Name = "TBS", .UomID = 1, .StatusID = VO.Status.Values.Active, .Remarks = "", .LogBy = "TESTER"})
         db.Execute("INSERT INTO mstCheckType (ID, Initial, Name, StatusID) VALUES (1, 'I', 'MASUK', 1)")
+        BL.Server.ServerDefault()
+        Using sqlCon As SqlConnection = ERPSLib.DL.SQL.OpenConnection()
+            Dim clsGroup As New VO.ChartOfAccountGroup With {.ID = 1, .Name = "KAS", .AliasName = "KAS", .COAType = 1, .StatusID = VO.Status.Values.Active, .LogBy = "TESTER"}
+            DL.ChartOfAccountGroup.SaveData(sqlCon, Nothing, True, clsGroup)
+            clsGroup.LogBy = "EDITOR"
+            DL.ChartOfAccountGroup.SaveData(sqlCon, Nothing, False, clsGroup)
+        End Using
 
         Dim dbHO As New Database(True, db.Folder, "HO")
         BL.BloodType.SaveData(True, New VO.BloodType With {.Name = "LAMA", .StatusID = VO.Status.Values.Active, .LogBy = "TESTER"})
@@ -53,6 +60,7 @@ Public Class HeadOfficeCopyTests
             For Each strClass In arrMasters
                 dicData(strClass) = CallBL(strClass, "CollectDataForPostToHO", sqlCon, Nothing)
             Next
+            dicData("ChartOfAccountGroup") = DL.ChartOfAccountGroup.CollectDataForPostToHO(sqlCon, Nothing)
         End Using
 
         BL.MaritalStatus.DeleteDataAll(db.Folder, dbHO.Name, "", "")
@@ -66,6 +74,10 @@ Public Class HeadOfficeCopyTests
                     CallBL(strClass, "SaveDataAll", sqlCon, sqlTrans, ToVO(strClass, dr))
                 Next
             Next
+            DL.ChartOfAccountGroup.DeleteDataAll(sqlCon, sqlTrans)
+            For Each dr As DataRow In dicData("ChartOfAccountGroup").Rows
+                DL.ChartOfAccountGroup.SaveDataAll(sqlCon, sqlTrans, ToVO("ChartOfAccountGroup", dr))
+            Next
             sqlTrans.Commit()
         End Using
 
@@ -73,6 +85,7 @@ Public Class HeadOfficeCopyTests
             Assert.Equal(db.Scalar("SELECT COUNT(ID) FROM mst" & strClass), dbHO.Scalar("SELECT COUNT(ID) FROM mst" & strClass))
         Next
         Assert.Equal(0D, dbHO.Scalar("SELECT COUNT(ID) FROM mstWorkHoursByDay"))
+        Assert.Equal({"TESTER", "EDITOR"}, {CStr(dbHO.Scalar("SELECT CreatedBy FROM mstChartOfAccountGroup")), CStr(dbHO.Scalar("SELECT LogBy FROM mstChartOfAccountGroup"))})
         dbHO.Use()
         Assert.Equal({"AB"}, BL.BloodType.ListData().Rows.Cast(Of DataRow)().Select(Function(dr) CStr(dr("Name"))))
         Assert.True(BL.Program.GetDetail(1).IsDeleted)
