@@ -272,7 +272,7 @@ Public Class AccountPayable
                     If clsData.Modules.Trim = "PB" Then
                         DL.BusinessPartnerAPBalance.CalculateTotalUsed(sqlCon, sqlTrans, dtlRow.PurchaseID)
                     ElseIf clsData.Modules.Trim = "PDP" Then
-
+                        DL.Receive.CalculateTotalUsedDownPayment(sqlCon, sqlTrans, dtlRow.PurchaseID)
                     ElseIf clsData.Modules.Trim = "PI" Then
                         DL.Receive.CalculateTotalUsedReceivePayment(sqlCon, sqlTrans, dtlRow.PurchaseID)
                     ElseIf clsData.Modules.Trim = "TDP" Then

@@ -87,7 +87,7 @@ Public Class EmployeeSchedule
                 clsDet = DL.EmployeeSchedule.GetDetailDetail(sqlCon, sqlTrans, clsData.ID, drRow("EmployeeID"))
                 ' This reopens the period end that the detail save below closed for this employee,
                 ' so the edited periods can be checked and closed again from a clean state.
-                DL.EmployeeSchedule.UpdatePeriodTo(sqlCon, sqlTrans, clsDet.ID, CDate("3000/01/01"))
+                If IsNothing(clsDet.ID) = False Then DL.EmployeeSchedule.UpdatePeriodTo(sqlCon, sqlTrans, clsDet.ID, CDate("3000/01/01"))
             Next
         End If
 
@@ -208,7 +208,7 @@ Public Class EmployeeSchedule
             clsDet = DL.EmployeeSchedule.GetDetailDetail(sqlCon, sqlTrans, strID, drRow("EmployeeID"))
             ' Each employee's earlier detail gets its open-ended period end back, so it becomes
             ' the current one again once this schedule is deleted.
-            DL.EmployeeSchedule.UpdatePeriodTo(sqlCon, sqlTrans, clsDet.ID, CDate("3000/01/01"))
+            If IsNothing(clsDet.ID) = False Then DL.EmployeeSchedule.UpdatePeriodTo(sqlCon, sqlTrans, clsDet.ID, CDate("3000/01/01"))
         Next
         Call DL.EmployeeSchedule.DeleteData(sqlCon, sqlTrans, strID)
         Call SaveDataStatus(sqlCon, sqlTrans, strID, "HAPUS", UI.usUserApp.UserID, strRemarks)

@@ -1,7 +1,8 @@
 ' Stand-in for SQL Server over SQLite: the command and its parameters.
 ' The command text is translated from T-SQL (TSql.vb) and run on the SQLite connection. Values are
 ' bound as SQL Server would store them: dates as text yyyy-MM-dd HH:mm:ss.fff, bits as 0/1, VarChar
-' cut to its Size.
+' cut to its Size. As on SQL Server, an input parameter whose Value is Nothing is refused as not
+' supplied; DBNull.Value is NULL.
 Imports System.Collections
 
 Namespace System.Data.SqlClient
@@ -146,6 +147,7 @@ Namespace System.Data.SqlClient
 
         ''' <summary>The value as SQLite stores it for this SqlDbType.</summary>
         Friend Function StoredValue() As Object
+            If Value Is Nothing AndAlso Direction = ParameterDirection.Input Then Throw New SqlException("The parameterized query expects the parameter '" & ParameterName & "', which was not supplied.", Nothing)
             If Value Is Nothing OrElse IsDBNull(Value) Then Return DBNull.Value
             Select Case SqlDbType
                 Case SqlDbType.Bit

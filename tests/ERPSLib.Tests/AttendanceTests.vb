@@ -120,7 +120,8 @@ Public Class AttendanceTests
 
     <Fact>
     Public Sub Schedule_IsSubmittedUnsubmittedAndDeleted_AndASubmittedOneIsRefused()
-        Dim strID As String = BL.EmployeeSchedule.SaveData(True, NewSchedule(BL.Employee.SaveData(True, HeadOfficeAndLocation.NewEmployee("DEDI"))))
+        Dim clsData As VO.EmployeeSchedule = NewSchedule(BL.Employee.SaveData(True, HeadOfficeAndLocation.NewEmployee("DEDI")))
+        Dim strID As String = BL.EmployeeSchedule.SaveData(True, clsData)
         Assert.StartsWith("ES" & Format(dtmDay1, "yyyyMMdd") & "-SJ-01-", strID)
         Assert.Single(BL.EmployeeSchedule.ListDataDetail(strID).Rows)
         Assert.Single(ReferenceMasterTests.Rows(BL.EmployeeSchedule.ListData(1, 2, dtmDay1, dtmDay1, 0), "ID", strID))
@@ -128,6 +129,7 @@ Public Class AttendanceTests
         BL.EmployeeSchedule.Submit(strID, "")
         Assert.Equal(4, BL.EmployeeSchedule.GetDetail(strID).StatusID)
         Assert.Contains("telah di submit", Assert.ThrowsAny(Of Exception)(Sub() BL.EmployeeSchedule.DeleteData(strID, "")).Message)
+        Assert.Contains("telah di submit", Assert.ThrowsAny(Of Exception)(Function() BL.EmployeeSchedule.SaveData(False, clsData)).Message)
         Assert.Contains("telah SUBMIT", Assert.ThrowsAny(Of Exception)(Function() BL.EmployeeSchedule.Submit(strID, "")).Message)
 
         BL.EmployeeSchedule.Unsubmit(strID, "")
