@@ -30,6 +30,7 @@ Public Class BloodType
                 End If
 
                 DL.BloodType.SaveData(sqlCon, Nothing, bolNew, clsData)
+                bolRetVal = True
             Catch ex As Exception
                 Throw ex
             End Try
