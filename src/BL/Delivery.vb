@@ -105,6 +105,8 @@ Namespace BL
                             End If
                         End If
                     End If
+                    Dim clsOldData As VO.Delivery = Nothing
+                    If Not bolNew Then clsOldData = DL.Delivery.GetDetail(sqlCon, sqlTrans, clsData.ID)
                     'save data
                     DL.Delivery.SaveData(sqlCon, sqlTrans, bolNew, clsData)
                     'save status
@@ -118,6 +120,9 @@ Namespace BL
                     ' Usage on the sales contract line is recalculated after the save and any
                     ' submit, and before the commit, so it sees this delivery's new values.
                     DL.SalesContract.CalculateDeliveryTotalUsed(sqlCon, sqlTrans, clsData.SCDetailID)
+                    If clsOldData IsNot Nothing AndAlso clsOldData.SCDetailID <> clsData.SCDetailID Then
+                        DL.SalesContract.CalculateDeliveryTotalUsed(sqlCon, sqlTrans, clsOldData.SCDetailID)
+                    End If
                     sqlTrans.Commit()
                 Catch ex As Exception
                     sqlTrans.Rollback()
@@ -281,6 +286,7 @@ Namespace BL
                     SaveDataStatus(sqlCon, sqlTrans, strID, "BATAL SUBMIT", usUserApp.UserID, strRemarks)
 
                     sqlTrans.Commit()
+                    bolResult = True
                 Catch ex As Exception
                     sqlTrans.Rollback()
                     Throw ex
@@ -313,6 +319,7 @@ Namespace BL
                     SaveDataStatus(sqlCon, sqlTrans, strID, "APPROVE", usUserApp.UserID, strRemarks)
 
                     sqlTrans.Commit()
+                    bolResult = True
                 Catch ex As Exception
                     sqlTrans.Rollback()
                     Throw ex
@@ -349,6 +356,7 @@ Namespace BL
                     SaveDataStatus(sqlCon, sqlTrans, strID, "BATAL APPROVE", usUserApp.UserID, strRemarks)
 
                     sqlTrans.Commit()
+                    bolResult = True
                 Catch ex As Exception
                     sqlTrans.Rollback()
                     Throw ex

@@ -69,29 +69,33 @@ Public Class DeliveryTests
     <Fact>
     Public Sub Delivery_CountsAgainstItsContractLine_AndFollowsTheApprovalRules()
         Dim strLineID As String = ApprovedContractLine("SC-B")
-        Dim clsData As VO.Delivery = NewDelivery(strLineID, Today.AddDays(-3))
+        Dim clsData As VO.Delivery = NewDelivery(ApprovedContractLine("SC-B2"), Today.AddDays(-3))
         Dim strID As String = BL.Delivery.SaveData(True, clsData)
         Assert.StartsWith("SD" & Format(Today.AddDays(-3), "yyyyMMdd") & "-SJ-01-", strID)
+        clsData.SCID = "SC-B"
+        clsData.SCDetailID = strLineID
+        BL.Delivery.SaveData(False, clsData)
         Using sqlCon As SqlConnection = Connect()
             Assert.Equal(10000D, DL.SalesContract.GetDetailItem(sqlCon, Nothing, "SC-B", 1).DeliveryQuantity)
+            Assert.Equal(0D, DL.SalesContract.GetDetailItem(sqlCon, Nothing, "SC-B2", 1).DeliveryQuantity)
         End Using
         Assert.Contains("masih DRAFT", Assert.ThrowsAny(Of Exception)(Function() BL.Delivery.Approve(strID, "")).Message)
 
         BL.Delivery.Submit(strID, "")
         Assert.Contains("telah SUBMIT", Assert.ThrowsAny(Of Exception)(Function() BL.Delivery.Submit(strID, "")).Message)
         Assert.Contains("telah di submit", Assert.ThrowsAny(Of Exception)(Function() BL.Delivery.SaveData(False, clsData)).Message)
-        BL.Delivery.Approve(strID, "")
+        Assert.True(BL.Delivery.Approve(strID, ""))
         Assert.Contains("telah di Approve", Assert.ThrowsAny(Of Exception)(Sub() BL.Delivery.DeleteData(strID, "", False)).Message)
         Assert.Single(BL.Delivery.PrintBonPengirimanVer00(strID).Rows)
 
-        BL.Delivery.Unapprove(strID, "")
-        BL.Delivery.Unsubmit(strID, "")
+        Assert.True(BL.Delivery.Unapprove(strID, ""))
+        Assert.True(BL.Delivery.Unsubmit(strID, ""))
         BL.Delivery.DeleteData(strID, "", False)
         Using sqlCon As SqlConnection = Connect()
             Assert.Equal(0D, DL.SalesContract.GetDetailItem(sqlCon, Nothing, "SC-B", 1).DeliveryQuantity)
         End Using
         Assert.Contains("dihapus", Assert.ThrowsAny(Of Exception)(Function() BL.Delivery.Submit(strID, "")).Message)
-        Assert.Equal({"BARU", "SUBMIT", "APPROVE", "BATAL APPROVE", "BATAL SUBMIT", "HAPUS"},
+        Assert.Equal({"BARU", "EDIT", "SUBMIT", "APPROVE", "BATAL APPROVE", "BATAL SUBMIT", "HAPUS"},
                      BL.Delivery.ListDataStatus(strID).Rows.Cast(Of DataRow)().Select(Function(dr) CStr(dr("Status"))))
     End Sub
 
