@@ -167,11 +167,11 @@ Public Class EmployeeAttendance
         End If
 
         ' Scheduled WorkHours apply only when the employee is on time on both ends. Otherwise, and
-        ' for every overtime record, the hours are calculated from the actual punches and
-        ' BreakHours.
+        ' for every overtime record, the hours are calculated from the schedule-adjusted in and
+        ' out times and BreakHours.
         Dim dblWorkHours As Decimal = drEmployeeSchedule.First.Item("WorkHours")
         If bolRoundHour = True Then
-            dblWorkHours = BL.Employee.CalculateWorkTime(dtmTimeIn, dtmTimeOut, drEmployeeSchedule.First.Item("BreakHours"))
+            dblWorkHours = BL.Employee.CalculateWorkTime(dtmHourTimeIn, dtmHourTimeOut, drEmployeeSchedule.First.Item("BreakHours"))
         End If
 
         'ISI DATA ABSENSI

@@ -80,6 +80,13 @@ Public Class AttendanceTests
             BL.EmployeeAttendance.SetIsPostedHO(sqlCon, Nothing, 1, 2, dtmDay1, dtmDay2, True)
             Assert.Empty(BL.EmployeeAttendance.CollectDataForPost(sqlCon, Nothing, 1, 2, dtmDay1, dtmDay2, VO.PostData.SyncType.LocationToHO).Rows)
         End Using
+
+        Dim dtmDay3 As Date = dtmDay2.AddDays(1)
+        Punch(arrIDs(0), dtmDay3.AddHours(7.75), "I")
+        Punch(arrIDs(0), dtmDay3.AddHours(16), "O")
+        BL.CheckInOutMachine.PostData(dtmDay3, dtmDay3)
+        BL.EmployeeAttendance.CalculateAttendance(1, 2, {arrIDs(0)}.ToList(), New List(Of Date) From {dtmDay3})
+        Assert.Equal(7D, CDec(BL.EmployeeAttendance.ListData(2, 1, dtmDay3, dtmDay3).Rows(0)("WorkHours")))
     End Sub
 
     <Fact>
