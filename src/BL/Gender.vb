@@ -36,6 +36,7 @@ Public Class Gender
                 End If
 
                 DL.Gender.SaveData(sqlCon, Nothing, bolNew, clsData)
+                bolResult = True
 
             Catch ex As Exception
                 Throw ex
