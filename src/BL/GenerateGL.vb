@@ -9,9 +9,9 @@ Namespace BL
 Public Class GenerateGL
     Shared Function ListData(ByVal intCompanyID As Integer, ByVal intProgramID As Integer, ByVal intType As VO.GenerateGL.TypeValue, ByVal dtmDateFrom As Date, ByVal dtmDateTo As Date) As DataTable
         ' Moves the end date to 23:59:59 so that rows stamped during the last day are still in
-        ' range. A DateTo at midnight becomes 23:59:59 of the same day, while a DateTo that
-        ' already has a time is pushed that much further.
-        dtmDateTo = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+        ' range. Any time of day on DateTo is dropped first, so the end is always 23:59:59
+        ' of that same day.
+        dtmDateTo = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
 
         Server.ServerDefault()
         Using sqlCon As SqlConnection = DL.SQL.OpenConnection
