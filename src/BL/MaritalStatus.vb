@@ -36,6 +36,7 @@ Public Class MaritalStatus
                 End If
 
                 DL.MaritalStatus.SaveData(sqlCon, Nothing, bolNew, clsData)
+                bolResult = True
 
             Catch ex As Exception
                 Throw ex
