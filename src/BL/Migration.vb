@@ -531,6 +531,7 @@ Public Class Migration
             "ALTER TABLE traReceive ADD TotalDownPaymentPPHFee DECIMAL(18,2) NOT NULL CONSTRAINT DF_traReceive_TotalDownPaymentPPHFee DEFAULT ((0)) " & vbCrLf &
             "ALTER TABLE traReceive ADD TotalPaymentPPNFee DECIMAL(18,2) NOT NULL CONSTRAINT DF_traReceive_TotalPaymentPPNFee DEFAULT ((0)) " & vbCrLf &
             "ALTER TABLE traReceive ADD TotalPaymentPPHFee DECIMAL(18,2) NOT NULL CONSTRAINT DF_traReceive_TotalPaymentPPHFee DEFAULT ((0)) " & vbCrLf &
+            "INSERT INTO sysAppVersion (Version) SELECT '1.0.0.24' WHERE NOT EXISTS (SELECT 1 FROM sysAppVersion) " & vbCrLf &
             "UPDATE sysAppVersion SET Version='1.0.0.24'  " & vbCrLf
         dataMigration.LogBy = UI.usUserApp.UserID
 

@@ -37,7 +37,10 @@ Public Class MigrationTests
     End Sub
 
     <Fact>
-    Public Sub AppVersion_IsEmptyOnAnEmptyTable_ThenTheNewestRow()
+    Public Sub AppVersion_IsTheMigratedOne_EmptyOnAnEmptyTable_ThenTheNewestRow()
+        Assert.Equal("1.0.0.24", BL.AppVersion.GetDetail().Version)
+
+        db.Execute("DELETE FROM sysAppVersion")
         Assert.Equal(0, BL.AppVersion.GetDetail().ID)
         Assert.Null(BL.AppVersion.GetDetail().Version)
 
