@@ -43,6 +43,7 @@ Namespace BL
                     End If
 
                     ERPSLib.DL.Nationality.SaveData(sqlcon, Nothing, bolNew, clsData)
+                    bolResult = True
                 Catch ex As Exception
                     Throw ex
                 End Try
