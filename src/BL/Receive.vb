@@ -318,6 +318,7 @@ Public Class Receive
                 DL.Receive.Unsubmit(sqlCon, sqlTrans, strID)
                 SaveDataStatus(sqlCon, sqlTrans, strID, "BATAL SETUP POTONGAN", usUserApp.UserID, strRemarks)
                 sqlTrans.Commit()
+                bolResult = True
             Catch ex As Exception
                 sqlTrans.Rollback()
                 Throw ex
@@ -336,6 +337,7 @@ Public Class Receive
                 Approve(sqlCon, sqlTrans, strID, strRemarks)
 
                 sqlTrans.Commit()
+                bolResult = True
             Catch ex As Exception
                 sqlTrans.Rollback()
                 Throw ex
@@ -346,12 +348,14 @@ Public Class Receive
     End Function
 
     ''' <summary>
-    ''' Status 3 or 5, a deleted record or a posted journal raises before approval.
+    ''' Status 3, 8, 9 or 5, a deleted record or a posted journal raises before approval.
     ''' </summary>
     Public Shared Sub Approve(ByRef sqlCon As SqlClient.SqlConnection, ByRef sqlTrans As SqlClient.SqlTransaction, ByVal strID As String, ByVal strRemarks As String, Optional ByVal bolSetStatus As Boolean = True)
         Dim intStatusID As Integer = DL.Receive.GetStatusID(sqlCon, sqlTrans, strID)
         If intStatusID = 3 Then
             Err.Raise(515, , "Data tidak dapat di Approve. Dikarenakan status data masih DRAFT")
+        ElseIf intStatusID = 8 Or intStatusID = 9 Then
+            Err.Raise(515, , "Data tidak dapat di Approve. Dikarenakan status data belum SUBMIT")
         ElseIf intStatusID = 5 Then
             Err.Raise(515, , "Data tidak dapat di Approve. Dikarenakan status data telah APPROVED")
         ElseIf DL.Receive.IsDeleted(sqlCon, sqlTrans, strID) = True Then
@@ -402,6 +406,7 @@ Public Class Receive
                 Unapprove(sqlCon, sqlTrans, strID, strRemarks)
                 SaveDataStatus(sqlCon, sqlTrans, strID, "BATAL APPROVE", usUserApp.UserID, strRemarks)
                 sqlTrans.Commit()
+                bolResult = True
             Catch ex As Exception
                 sqlTrans.Rollback()
                 Throw ex
@@ -490,28 +495,35 @@ Public Class Receive
                 Err.Raise(515, , "Data tidak dapat diproses. Dikarenakan data telah dilanjutkan proses Generate Jurnal")
             End If
 
-            ' Unlike the overload that takes a partner, this one unapproves and re-approves every
-            ' listed row whatever its ApprovedBy value.
-            Unapprove(sqlCon, sqlTrans, dr("ID"), "")
+            ' As in ReCalculatePrice, only approved rows are unapproved and re-approved.
+            If dr("ApprovedBy") <> "" Then
+                Unapprove(sqlCon, sqlTrans, dr("ID"), "")
+            End If
             DL.Receive.Unsubmit(sqlCon, sqlTrans, dr("ID"))
             Submit(sqlCon, sqlTrans, dr("ID"), "RE-CALCULATE PRICE / FEE")
-            Approve(sqlCon, sqlTrans, dr("ID"), "", False)
+            If dr("ApprovedBy") <> "" Then
+                Approve(sqlCon, sqlTrans, dr("ID"), "", False)
+            End If
         Next
     End Sub
 
     Public Shared Sub ReCalculatePrice(ByRef sqlCon As SqlClient.SqlConnection, ByRef sqlTrans As SqlClient.SqlTransaction, ByVal intProgramID As Integer, ByVal intCompanyID As Integer, ByVal dtmDateFrom As Date, ByVal dtmDateTo As Date, ByVal intItemID As Integer)
-        ' Passes 0 as the partner filter. Every listed row goes through the same unapprove,
-        ' unsubmit, submit and approve cycle as in ReCalculateIncentive.
+        ' Passes 0 as the partner filter. As in the overload taking a partner, only approved
+        ' rows are unapproved and re-approved around the unsubmit and submit.
         Dim dt As DataTable = DL.Receive.ListDataForCalculatePrice(sqlCon, sqlTrans, intProgramID, intCompanyID, dtmDateFrom.Date, dtmDateTo.Date, 0, intItemID)
         For Each dr As DataRow In dt.Rows
             If DL.Receive.IsPostedGL(sqlCon, sqlTrans, dr("ID")) = True Then
                 Err.Raise(515, , "Data tidak dapat diproses. Dikarenakan data telah dilanjutkan proses Generate Jurnal")
             End If
 
-            Unapprove(sqlCon, sqlTrans, dr("ID"), "")
+            If dr("ApprovedBy") <> "" Then
+                Unapprove(sqlCon, sqlTrans, dr("ID"), "")
+            End If
             DL.Receive.Unsubmit(sqlCon, sqlTrans, dr("ID"))
             Submit(sqlCon, sqlTrans, dr("ID"), "RE-CALCULATE PRICE / FEE")
-            Approve(sqlCon, sqlTrans, dr("ID"), "", False)
+            If dr("ApprovedBy") <> "" Then
+                Approve(sqlCon, sqlTrans, dr("ID"), "", False)
+            End If
         Next
     End Sub
 

@@ -39,6 +39,7 @@ Public Class ReceiveTests
         Assert.StartsWith("RCV" & Format(dtmDay1, "yyyyMMdd") & "-SJ-01-", clsData.ID)
         Assert.Equal(9, BL.Receive.GetDetail(clsData.ID).StatusID)
         Assert.Contains("telah Timbang Tarra", Assert.ThrowsAny(Of Exception)(Function() BL.Receive.SaveData(False, clsData)).Message)
+        Assert.Contains("belum SUBMIT", Assert.ThrowsAny(Of Exception)(Function() BL.Receive.Approve(clsData.ID, "")).Message)
 
         BL.Receive.Submit(clsData.ID, "")
         Dim clsSubmitted As VO.Receive = BL.Receive.GetDetail(clsData.ID)
@@ -49,13 +50,13 @@ Public Class ReceiveTests
         Assert.Equal(62500D, clsSubmitted.TotalPPH)
         Assert.Contains("telah di submit", Assert.ThrowsAny(Of Exception)(Sub() BL.Receive.DeleteData(clsData.ID, "")).Message)
 
-        BL.Receive.Approve(clsData.ID, "")
+        Assert.True(BL.Receive.Approve(clsData.ID, ""))
         Assert.Contains("telah APPROVED", Assert.ThrowsAny(Of Exception)(Function() BL.Receive.Approve(clsData.ID, "")).Message)
         clsData.Process = VO.Save.Process.Deduction
         Assert.Contains("telah di approve", Assert.ThrowsAny(Of Exception)(Function() BL.Receive.SaveData(False, clsData)).Message)
 
-        BL.Receive.Unapprove(clsData.ID, "")
-        BL.Receive.Unsubmit(clsData.ID, "")
+        Assert.True(BL.Receive.Unapprove(clsData.ID, ""))
+        Assert.True(BL.Receive.Unsubmit(clsData.ID, ""))
         Assert.Equal(9, BL.Receive.GetDetail(clsData.ID).StatusID)
         BL.Receive.DeleteData(clsData.ID, "")
         Assert.Contains("sudah pernah dihapus", Assert.ThrowsAny(Of Exception)(Function() BL.Receive.SaveData(False, clsData)).Message)
@@ -68,6 +69,8 @@ Public Class ReceiveTests
         Dim clsData As VO.Receive = WeighedReceipt(dtmDay2)
         BL.Receive.Submit(clsData.ID, "")
         BL.Receive.Approve(clsData.ID, "")
+        Dim clsSubmitted As VO.Receive = WeighedReceipt(dtmDay2)
+        BL.Receive.Submit(clsSubmitted.ID, "")
         db.Execute("INSERT INTO mstBusinessPartnerPrice (ID, BPID, ItemID, DateFrom, DateTo, PurchasePrice, PPN, PPH) VALUES ('P2', 1, 1, '" & dtmDay2.ToString("yyyy-MM-dd") & "', '3000-01-01', 3000, 0, 0)")
         db.Execute("INSERT INTO mstBusinessPartnerPrice (ID, BPID, ItemID, DateFrom, DateTo, PurchasePrice, PPN, PPH) VALUES ('P3', 1, 1, '" & dtmDay2.AddDays(1).ToString("yyyy-MM-dd") & "', '3000-01-01', 9999, 0, 0)")
 
@@ -75,12 +78,14 @@ Public Class ReceiveTests
         Using sqlCon As SqlConnection = ERPSLib.DL.SQL.OpenConnection()
             Dim sqlTrans As SqlTransaction = sqlCon.BeginTransaction()
             BL.Receive.ReCalculatePrice(sqlCon, sqlTrans, 1, 2, dtmDay2, dtmDay2, 1, 1)
+            BL.Receive.ReCalculatePrice(sqlCon, sqlTrans, 1, 2, dtmDay2, dtmDay2, 1)
             sqlTrans.Commit()
         End Using
         Dim clsPriced As VO.Receive = BL.Receive.GetDetail(clsData.ID)
         Assert.Equal(3000D, clsPriced.Price)
         Assert.Equal(30000000D, clsPriced.TotalDPP)
         Assert.Equal(5, clsPriced.StatusID)
+        Assert.Equal(4, BL.Receive.GetDetail(clsSubmitted.ID).StatusID)
     End Sub
 
     <Fact>
