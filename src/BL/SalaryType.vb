@@ -34,6 +34,7 @@ Namespace BL
                         End If
                     End If
                     DL.SalaryType.SaveData(sqlCon, Nothing, bolNew, clsData)
+                    bolSuccess = True
                 Catch ex As Exception
                     Throw ex
                 End Try
