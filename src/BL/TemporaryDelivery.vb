@@ -225,10 +225,12 @@ Public Class TemporaryDelivery
             Try
                 Dim intStatusID As Integer = DL.TemporaryDelivery.GetStatusID(SQLCon, SQLTrans, strID)
 
-                ' Only DRAFT (3) and deleted records are rejected. Any other status is passed to
-                ' DL Unsubmit.
+                ' DRAFT (3), APPROVED (5) and deleted records are rejected. Any other status is
+                ' passed to DL Unsubmit.
                 If intStatusID = 3 Then
                     Err.Raise(515, "", "Data tidak dapat di batal submit. Dikarenakan status data telah DRAFT")
+                ElseIf intStatusID = 5 Then
+                    Err.Raise(515, "", "Data tidak dapat di batal submit. Dikarenakan status data telah APPROVED")
                 ElseIf DL.TemporaryDelivery.IsDeleted(SQLCon, SQLTrans, strID) Then
                     Err.Raise(515, "", "Data tidak dapat di batal submit. Dikarenakan data telah dihapus")
                 End If
@@ -236,6 +238,7 @@ Public Class TemporaryDelivery
                 DL.TemporaryDelivery.Unsubmit(SQLCon, SQLTrans, strID)
                 SaveDataStatus(SQLCon, SQLTrans, strID, "BATAL SUBMIT", usUserApp.UserID, strRemarks)
                 SQLTrans.Commit()
+                Unsubmit = True
             Catch ex As Exception
                 SQLTrans.Rollback()
                 Throw ex
@@ -252,10 +255,12 @@ Public Class TemporaryDelivery
             Try
                 Dim intStatusID As Integer = DL.TemporaryDelivery.GetStatusID(SQLCon, SQLTrans, strID)
 
-                ' Rejects DRAFT (3) and APPROVED (5). A record must be in another status, such as
-                ' submitted, to reach DL Approve.
+                ' Rejects DRAFT (3), weigh-in (11), weigh-out (12) and APPROVED (5). A record must be
+                ' in another status, such as submitted, to reach DL Approve.
                 If intStatusID = 3 Then
                     Err.Raise(515, "", "Data tidak dapat di Approve. Dikarenakan status data masih DRAFT")
+                ElseIf intStatusID = 11 Or intStatusID = 12 Then
+                    Err.Raise(515, "", "Data tidak dapat di Approve. Dikarenakan status data belum SUBMIT")
                 ElseIf intStatusID = 5 Then
                     Err.Raise(515, "", "Data tidak dapat di Approve. Dikarenakan status data telah APPROVED")
                 ElseIf DL.TemporaryDelivery.IsDeleted(SQLCon, SQLTrans, strID) Then
@@ -265,6 +270,7 @@ Public Class TemporaryDelivery
                 DL.TemporaryDelivery.Approve(SQLCon, SQLTrans, strID)
                 SaveDataStatus(SQLCon, SQLTrans, strID, "APPROVE", usUserApp.UserID, strRemarks)
                 SQLTrans.Commit()
+                Approve = True
             Catch ex As Exception
                 SQLTrans.Rollback()
                 Throw ex
@@ -296,6 +302,7 @@ Public Class TemporaryDelivery
                 DL.TemporaryDelivery.Unapprove(SQLCon, SQLTrans, strID)
                 SaveDataStatus(SQLCon, SQLTrans, strID, "BATAL APPROVE", usUserApp.UserID, strRemarks)
                 SQLTrans.Commit()
+                Unapprove = True
             Catch ex As Exception
                 SQLTrans.Rollback()
                 Throw ex

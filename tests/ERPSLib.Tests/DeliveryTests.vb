@@ -140,9 +140,11 @@ Public Class DeliveryTests
         Assert.Equal(12, BL.TemporaryDelivery.GetDetail(strID).StatusID)
         Assert.Contains("telah Timbang Keluar", Assert.ThrowsAny(Of Exception)(Function() BL.TemporaryDelivery.SaveData(False, clsData)).Message)
 
+        Assert.Contains("belum SUBMIT", Assert.ThrowsAny(Of Exception)(Function() BL.TemporaryDelivery.Approve(strID, "")).Message)
         BL.TemporaryDelivery.Submit(strID, "")
-        BL.TemporaryDelivery.Approve(strID, "")
+        Assert.True(BL.TemporaryDelivery.Approve(strID, ""))
         Assert.Contains("telah APPROVED", Assert.ThrowsAny(Of Exception)(Function() BL.TemporaryDelivery.Approve(strID, "")).Message)
+        Assert.Contains("telah APPROVED", Assert.ThrowsAny(Of Exception)(Function() BL.TemporaryDelivery.Unsubmit(strID, "")).Message)
         Assert.Contains("telah di Approve", Assert.ThrowsAny(Of Exception)(Sub() BL.TemporaryDelivery.DeleteData(strID, "", False)).Message)
         BL.TemporaryDelivery.Unapprove(strID, "")
         BL.TemporaryDelivery.Unsubmit(strID, "")
