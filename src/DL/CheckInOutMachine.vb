@@ -294,8 +294,8 @@ Public Class CheckInOutMachine
     End Sub
 
     ''' <summary>
-    ''' Returns the four-character suffix of the most recently created ID that starts with strNewID,
-    ''' as an Integer, or 0 when no ID starts with it. For example, prefix "CIO2403" with latest ID
+    ''' Returns the highest four-character suffix among IDs that start with strNewID,
+    ''' as an Integer, or 0 when no ID starts with it. For example, prefix "CIO2403" with highest ID
     ''' "CIO24030007" gives 7.
     ''' </summary>
     Public Shared Function GetMaxID(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, strNewID As String) As Integer
@@ -312,7 +312,7 @@ Public Class CheckInOutMachine
                                 "FROM traCheckInOutMachine " & vbCrLf &
                                 "WHERE " & vbCrLf &
                                 "   LEFT(ID,@Length)=@ID " & vbCrLf &
-                                "ORDER BY CreatedDate DESC " & vbCrLf
+                                "ORDER BY RIGHT(ID, 4) DESC " & vbCrLf
 
                 ' The parameter is sized to the prefix, so it compares against LEFT(ID,@Length) at
                 ' the same length.
