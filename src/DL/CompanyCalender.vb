@@ -57,11 +57,11 @@ Namespace DL
                 ' The lower bound drops any time of day, so the range starts at midnight of
                 ' dtmDateFrom.
                 .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom.Date
-                ' When dtmDateTo has no time part, the upper bound is the last whole second of
-                ' that day. For example, midnight on the 31st becomes 23:59:59 on the 31st, so
-                ' Periods later that day are included.
+                ' Any time of day on dtmDateTo is dropped, so the upper bound is the last whole
+                ' second of that day. For example, noon on the 31st becomes 23:59:59 on the 31st,
+                ' so Periods later that day are included.
                 .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = _
-                    dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+                    dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
                 ' This parameter is added even when the status filter is left out. SQL Server
                 ' accepts a parameter that the text does not use.
                 .Parameters.Add("@StatusID", SqlDbType.Int).Value = intStatusID

@@ -172,6 +172,7 @@ Public Class AttendanceTests
         BL.CompanyCalender.SaveData(False, clsData)
         Assert.Equal({False, True}, BL.CompanyCalender.ListDataDetail(strID).Rows.Cast(Of DataRow)().Select(Function(dr) CBool(dr("IsHoliday"))))
         Assert.Single(ReferenceMasterTests.Rows(BL.CompanyCalender.ListData(1, 2, #3/1/2026#, #3/31/2026#, 0), "ID", strID))
+        Assert.Empty(ReferenceMasterTests.Rows(BL.CompanyCalender.ListData(1, 2, #2/1/2026#, #2/28/2026 12:00:00 PM#, 0), "ID", strID))
 
         BL.CompanyCalender.DeleteData(strID, "")
         Assert.Contains("sudah pernah dihapus", Assert.ThrowsAny(Of Exception)(Function() BL.CompanyCalender.SaveData(False, clsData)).Message)
