@@ -96,16 +96,16 @@ VALUES
                 .Connection = sqlCon
                 .Transaction = sqlTrans
                 .CommandType = CommandType.Text
-                ' Takes the last four characters of the most recently created ID that starts with
-                ' strNewID. The order is by CreatedDate, not by ID. For example, a prefix "ABC-"
-                ' whose latest row is "ABC-0012" yields 12. The result is 0 when no ID has the
-                ' prefix.
+                ' Takes the last four characters of the ID with the highest suffix among those that
+                ' start with strNewID. The order is by those four characters, not by CreatedDate. For
+                ' example, a prefix "ABC-" whose highest row is "ABC-0012" yields 12. The result is 0
+                ' when no ID has the prefix.
                 .CommandText = "SELECT TOP 1 
    ISNULL(RIGHT(ID, 4),'0000') AS ID 
 FROM traEmployeeAttendance 
 WHERE 
    LEFT(ID,@Length)=@ID 
-ORDER BY CreatedDate DESC 
+ORDER BY RIGHT(ID, 4) DESC 
 "
                 ' The parameter size is the prefix length, so the LEFT comparison matches the full
                 ' prefix width.
