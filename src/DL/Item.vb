@@ -392,7 +392,7 @@ Public Class Item
                     "   AND Name=@Name " & vbCrLf &
                     "   AND ID<>@ID " & vbCrLf
                 .CommandText = SQLQuery
-                .Parameters.Add("@Code", SqlDbType.VarChar, 10).Value = strCode
+                .Parameters.Add("@Code", SqlDbType.VarChar, 100).Value = strCode
                 .Parameters.Add("@Name", SqlDbType.VarChar, 500).Value = strName
                 .Parameters.Add("@ID", SqlDbType.Int).Value = intID
             End With
@@ -775,8 +775,8 @@ Public Class Item
     End Sub
 
     ''' <summary>
-    ''' Returns the numeric tail of the newest existing ID, not the next free number as GetMaxID
-    ''' does, so the caller has to add one itself. For example, if the most recently created ID
+    ''' Returns the numeric tail of the highest existing ID, not the next free number as GetMaxID
+    ''' does, so the caller has to add one itself. For example, if the highest ID
     ''' starting with strNewID ends in "0012", the result is 12. When no ID starts with strNewID,
     ''' the result is 0.
     ''' </summary>
@@ -796,7 +796,7 @@ Public Class Item
                     "FROM mstItemPurchasePrice " & vbCrLf &
                     "WHERE " & vbCrLf &
                     "   LEFT(ID,@Length)=@ID " & vbCrLf &
-                    "ORDER BY CreatedDate DESC " & vbCrLf
+                    "ORDER BY ID DESC " & vbCrLf
                 .CommandText = SQLQuery
                 .Parameters.Add("@ID", SqlDbType.VarChar, strNewID.Length).Value = strNewID
                 .Parameters.Add("@Length", SqlDbType.Int).Value = strNewID.Length
@@ -822,8 +822,8 @@ Public Class Item
     End Function
 
     ''' <summary>
-    ''' True when any price row has this ID. The ID is passed here as Int, while the other
-    ''' purchase-price methods pass it as text.
+    ''' True when any price row has this ID. The ID arrives as an Integer and is compared as
+    ''' text, as the other purchase-price methods pass it.
     ''' </summary>
     Public Shared Function DataExistsPurchasePrice(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, ByVal intID As Integer) As Boolean
         Dim SQLQuery As String
@@ -842,7 +842,7 @@ Public Class Item
                     "WHERE  " & vbCrLf &
                     "   ID=@ID " & vbCrLf
                 .CommandText = SQLQuery
-                .Parameters.Add("@ID", SqlDbType.Int).Value = intID
+                .Parameters.Add("@ID", SqlDbType.VarChar, 100).Value = intID.ToString()
             End With
 
             sqlDR = SQL.ExecuteReader(sqlCon, sqlCmd, 300)
@@ -1189,7 +1189,7 @@ Public Class Item
             .Parameters.Add("@Price", SqlDbType.Decimal).Value = clsData.Price
             .Parameters.Add("@PPN", SqlDbType.Decimal).Value = clsData.PPN
             .Parameters.Add("@PPH", SqlDbType.Decimal).Value = clsData.PPH
-            .Parameters.Add("@Remarks", SqlDbType.VarChar, 250).Value = clsData.Remarks
+            .Parameters.Add("@Remarks", SqlDbType.VarChar, 500).Value = clsData.Remarks
             .Parameters.Add("@CreatedBy", SqlDbType.VarChar, 20).Value = clsData.CreatedBy
             .Parameters.Add("@CreatedDate", SqlDbType.DateTime).Value = clsData.CreatedDate
             .Parameters.Add("@LogBy", SqlDbType.VarChar, 20).Value = clsData.LogBy

@@ -24,6 +24,8 @@ Public Class ItemTests
         BL.Item.SaveData(True, New VO.Item With {.Code = "BRD", .Name = "BRONDOLAN", .UomID = 1, .StatusID = VO.Status.Values.Active, .Remarks = "", .LogBy = "TESTER"})
         Dim clsTwin As New VO.Item With {.Code = "BRD", .Name = "BRONDOLAN", .UomID = 1, .StatusID = VO.Status.Values.Active, .Remarks = "", .LogBy = "TESTER"}
         Assert.Contains("sudah ada", Assert.ThrowsAny(Of Exception)(Function() BL.Item.SaveData(True, clsTwin)).Message)
+        clsTwin.Code = clsData.Code
+        Assert.Contains("sudah ada", Assert.ThrowsAny(Of Exception)(Function() BL.Item.SaveData(True, clsTwin)).Message)
 
         BL.Item.DeleteData(clsData.ID)
         Assert.Equal(2, BL.Item.GetDetail(clsData.ID).StatusID)
