@@ -344,7 +344,7 @@ Public Class Modules
             "           ,@LogDate " & vbCrLf & _
             "           ,@LogInc )" & vbCrLf
             .Parameters.Add("@ID", SqlDbType.Int).Value = clsData.ID
-            .Parameters.Add("@Name", SqlDbType.VarChar, 50).Value = clsData.Name
+            .Parameters.Add("@Name", SqlDbType.VarChar, 150).Value = clsData.Name
             .Parameters.Add("@IsDeleted", SqlDbType.Int).Value = clsData.IsDeleted
             .Parameters.Add("@CreatedBy", SqlDbType.VarChar, 20).Value = clsData.CreatedBy
             .Parameters.Add("@CreatedDate", SqlDbType.DateTime).Value = clsData.CreatedDate
