@@ -623,7 +623,7 @@ WHERE
             With sqlRead
                 If .HasRows Then
                     .Read()
-                    If .Item("DeliveryQuantity") > 0 Then bolIsAlreadyDelivery = True
+                    If Not IsDBNull(.Item("DeliveryQuantity")) AndAlso .Item("DeliveryQuantity") > 0 Then bolIsAlreadyDelivery = True
                 End If
             End With
 
