@@ -466,6 +466,7 @@ Public Class AccountPayable
 
                 SaveDataStatus(sqlCon, sqlTrans, strID, "BATAL SUBMIT", UI.usUserApp.UserID, strRemarks)
                 sqlTrans.Commit()
+                bolResult = True
             Catch ex As Exception
                 sqlTrans.Rollback()
                 Throw ex
@@ -501,6 +502,7 @@ Public Class AccountPayable
 
                 SaveDataStatus(sqlCon, sqlTrans, strID, "APPROVE", UI.usUserApp.UserID, strRemarks)
                 sqlTrans.Commit()
+                bolResult = True
             Catch ex As Exception
                 sqlTrans.Rollback()
                 Throw ex
@@ -536,6 +538,7 @@ Public Class AccountPayable
 
                 SaveDataStatus(sqlCon, sqlTrans, strID, "BATAL APPROVE", UI.usUserApp.UserID, strRemarks)
                 sqlTrans.Commit()
+                bolResult = True
             Catch ex As Exception
                 sqlTrans.Rollback()
                 Throw ex
@@ -565,6 +568,7 @@ Public Class AccountPayable
 
                 SaveDataStatus(sqlCon, sqlTrans, strID, "PROSES PEMBAYARAN", UI.usUserApp.UserID, strRemarks)
                 sqlTrans.Commit()
+                bolResult = True
             Catch ex As Exception
                 sqlTrans.Rollback()
                 Throw ex
@@ -592,6 +596,7 @@ Public Class AccountPayable
 
                 SaveDataStatus(sqlCon, sqlTrans, strID, "BATAL PROSES PEMBAYARAN", UI.usUserApp.UserID, strRemarks)
                 sqlTrans.Commit()
+                bolResult = True
             Catch ex As Exception
                 sqlTrans.Rollback()
                 Throw ex
@@ -619,6 +624,7 @@ Public Class AccountPayable
                 ' remarks.
                 SaveDataStatus(sqlCon, sqlTrans, strID, "UPDATE NOMOR FAKTUR PAJAK", UI.usUserApp.UserID, strRemarks)
                 sqlTrans.Commit()
+                bolResult = True
             Catch ex As Exception
                 sqlTrans.Rollback()
                 Throw ex

@@ -17,7 +17,7 @@ Public Class EmployeeClass
 
     ''' <summary>
     ''' For a new record the incoming ID is replaced by the GetMaxID result before any check. The
-    ''' function returns False on every path, so failures show up only as raised errors.
+    ''' function returns True once saved; failures show up only as raised errors.
     ''' </summary>
     Public Shared Function SaveData(ByVal bolNew As Boolean, ByVal clsData As VO.EmployeeClass) As Boolean
         SaveData = False
@@ -41,6 +41,7 @@ Public Class EmployeeClass
                 End If
 
                 DL.EmployeeClass.SaveData(sqlCon, Nothing, bolNew, clsData)
+                SaveData = True
             Catch ex As Exception
                 Throw ex
             End Try

@@ -9,8 +9,8 @@ Public Class EmployeeSalaryTypeClass
         End Using
     End Function
     ''' <summary>
-    ''' For a new record the incoming ID is replaced by GetMaxID, and the function returns False on
-    ''' every path. Errors are raised, not returned.
+    ''' For a new record the incoming ID is replaced by GetMaxID, and the function returns True once
+    ''' saved. Errors are raised, not returned.
     ''' </summary>
     Public Shared Function SaveData(ByVal bolNew As Boolean, ByVal clsData As VO.EmployeeSalaryTypeClass) As Boolean
         SaveData = False
@@ -32,6 +32,7 @@ Public Class EmployeeSalaryTypeClass
                 End If
 
                 DL.EmployeeSalaryTypeClass.SaveData(sqlCon, Nothing, bolNew, clsData)
+                SaveData = True
             Catch ex As Exception
                 Throw ex
             End Try

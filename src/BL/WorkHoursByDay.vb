@@ -29,6 +29,7 @@ Namespace BL
                         If DL.WorkHoursByDay.DataExists(sqlCon, Nothing, clsData.ID) = True Then Err.Raise(515, "", "ID sudah ada sebelumnya")
                     End If
                     DL.WorkHoursByDay.SaveData(sqlCon, Nothing, bolNew, clsData)
+                    bolResult = True
                 Catch ex As Exception
                     Throw ex
                 End Try

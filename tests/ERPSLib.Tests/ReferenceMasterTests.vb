@@ -44,32 +44,32 @@ Public Class ReferenceMasterTests
 
     <Fact>
     Public Sub Gender_Lifecycle()
-        Lifecycle(New VO.Gender, Sub(n, c) BL.Gender.SaveData(n, c), AddressOf BL.Gender.ListData, AddressOf BL.Gender.ListDataForCombo, Function(i) BL.Gender.GetDetail(i), AddressOf BL.Gender.DeleteData)
+        Lifecycle(New VO.Gender, Sub(n, c) Assert.True(BL.Gender.SaveData(n, c)), AddressOf BL.Gender.ListData, AddressOf BL.Gender.ListDataForCombo, Function(i) BL.Gender.GetDetail(i), AddressOf BL.Gender.DeleteData)
     End Sub
 
     <Fact>
     Public Sub BloodType_Lifecycle()
-        Lifecycle(New VO.BloodType, Sub(n, c) BL.BloodType.SaveData(n, c), AddressOf BL.BloodType.ListData, AddressOf BL.BloodType.ListDataForCombo, Function(i) BL.BloodType.GetDetail(i), AddressOf BL.BloodType.DeleteData)
+        Lifecycle(New VO.BloodType, Sub(n, c) Assert.True(BL.BloodType.SaveData(n, c)), AddressOf BL.BloodType.ListData, AddressOf BL.BloodType.ListDataForCombo, Function(i) BL.BloodType.GetDetail(i), AddressOf BL.BloodType.DeleteData)
     End Sub
 
     <Fact>
     Public Sub MaritalStatus_Lifecycle()
-        Lifecycle(New VO.MaritalStatus, Sub(n, c) BL.MaritalStatus.SaveData(n, c), AddressOf BL.MaritalStatus.ListData, AddressOf BL.MaritalStatus.ListDataForCombo, Function(i) BL.MaritalStatus.GetDetail(i), AddressOf BL.MaritalStatus.DeleteData)
+        Lifecycle(New VO.MaritalStatus, Sub(n, c) Assert.True(BL.MaritalStatus.SaveData(n, c)), AddressOf BL.MaritalStatus.ListData, AddressOf BL.MaritalStatus.ListDataForCombo, Function(i) BL.MaritalStatus.GetDetail(i), AddressOf BL.MaritalStatus.DeleteData)
     End Sub
 
     <Fact>
     Public Sub Nationality_Lifecycle()
-        Lifecycle(New VO.Nationality, Sub(n, c) BL.Nationality.SaveData(n, c), AddressOf BL.Nationality.ListData, AddressOf BL.Nationality.ListDataForCombo, Function(i) BL.Nationality.GetDetail(i), AddressOf BL.Nationality.DeleteData)
+        Lifecycle(New VO.Nationality, Sub(n, c) Assert.True(BL.Nationality.SaveData(n, c)), AddressOf BL.Nationality.ListData, AddressOf BL.Nationality.ListDataForCombo, Function(i) BL.Nationality.GetDetail(i), AddressOf BL.Nationality.DeleteData)
     End Sub
 
     <Fact>
     Public Sub Religion_Lifecycle()
-        Lifecycle(New VO.Religion, Sub(n, c) BL.Religion.SaveData(n, c), AddressOf BL.Religion.ListData, AddressOf BL.Religion.ListDataForCombo, Function(i) BL.Religion.GetDetail(i), AddressOf BL.Religion.DeleteData)
+        Lifecycle(New VO.Religion, Sub(n, c) Assert.True(BL.Religion.SaveData(n, c)), AddressOf BL.Religion.ListData, AddressOf BL.Religion.ListDataForCombo, Function(i) BL.Religion.GetDetail(i), AddressOf BL.Religion.DeleteData)
     End Sub
 
     <Fact>
     Public Sub SalaryType_Lifecycle()
-        Lifecycle(New VO.SalaryType, Sub(n, c) BL.SalaryType.SaveData(n, c), AddressOf BL.SalaryType.ListData, AddressOf BL.SalaryType.ListDataForCombo, Function(i) BL.SalaryType.GetDetail(i), AddressOf BL.SalaryType.DeleteData)
+        Lifecycle(New VO.SalaryType, Sub(n, c) Assert.True(BL.SalaryType.SaveData(n, c)), AddressOf BL.SalaryType.ListData, AddressOf BL.SalaryType.ListDataForCombo, Function(i) BL.SalaryType.GetDetail(i), AddressOf BL.SalaryType.DeleteData)
     End Sub
 
     <Fact>
@@ -89,14 +89,14 @@ Public Class ReferenceMasterTests
 
     <Fact>
     Public Sub EmployeeClass_Lifecycle_AndANameTakenByAnotherClassIsRefused()
-        Lifecycle(New VO.EmployeeClass, Sub(n, c) BL.EmployeeClass.SaveData(n, c), AddressOf BL.EmployeeClass.ListData, AddressOf BL.EmployeeClass.ListDataForCombo, Function(i) BL.EmployeeClass.GetDetail(i), AddressOf BL.EmployeeClass.DeleteData)
+        Lifecycle(New VO.EmployeeClass, Sub(n, c) Assert.True(BL.EmployeeClass.SaveData(n, c)), AddressOf BL.EmployeeClass.ListData, AddressOf BL.EmployeeClass.ListDataForCombo, Function(i) BL.EmployeeClass.GetDetail(i), AddressOf BL.EmployeeClass.DeleteData)
         Dim clsOther As New VO.EmployeeClass With {.Name = "DUA", .StatusID = VO.Status.Values.Active, .LogBy = "TESTER"}
         Assert.Contains("Nama sudah ada", Assert.ThrowsAny(Of Exception)(Sub() BL.EmployeeClass.SaveData(True, clsOther)).Message)
     End Sub
 
     <Fact>
     Public Sub WorkHoursByDay_Lifecycle()
-        Lifecycle(New VO.WorkHoursByDay With {.WorkDay = 1, .WorkHours = 8, .SalaryTypeID = 1, .Remarks = ""}, Sub(n, c) BL.WorkHoursByDay.SaveData(n, c), AddressOf BL.WorkHoursByDay.ListData, Nothing, Function(i) BL.WorkHoursByDay.GetDetail(i), AddressOf BL.WorkHoursByDay.DeleteData)
+        Lifecycle(New VO.WorkHoursByDay With {.WorkDay = 1, .WorkHours = 8, .SalaryTypeID = 1, .Remarks = ""}, Sub(n, c) Assert.True(BL.WorkHoursByDay.SaveData(n, c)), AddressOf BL.WorkHoursByDay.ListData, Nothing, Function(i) BL.WorkHoursByDay.GetDetail(i), AddressOf BL.WorkHoursByDay.DeleteData)
     End Sub
 
     <Fact>
@@ -122,7 +122,7 @@ Public Class ReferenceMasterTests
         Dim clsClass As New VO.EmployeeClass With {.Name = "GOLONGAN III", .StatusID = VO.Status.Values.Active, .LogBy = "TESTER"}
         BL.EmployeeClass.SaveData(True, clsClass)
         Dim clsData As New VO.EmployeeSalaryTypeClass With {.SalaryTypeID = intSalaryTypeID, .EmployeeClassID = clsClass.ID, .Salary = 3460000, .SalaryPerHour = 20000, .StatusID = VO.Status.Values.Active, .LogBy = "TESTER"}
-        BL.EmployeeSalaryTypeClass.SaveData(True, clsData)
+        Assert.True(BL.EmployeeSalaryTypeClass.SaveData(True, clsData))
         Dim intID As Integer = clsData.ID
         Assert.Single(Rows(BL.EmployeeSalaryTypeClass.ListData(), "ID", intID))
         Assert.Equal(intID, BL.EmployeeSalaryTypeClass.GetDetail(intSalaryTypeID, clsClass.ID).ID)
