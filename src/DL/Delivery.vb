@@ -602,10 +602,10 @@ Public Class Delivery
     End Sub
 
     ''' <summary>
-    ''' Returns the numeric value of the last four characters of the most recently created ID that
-    ''' starts with strNewID, or 0 when no ID has that prefix. The order is by CreatedDate, not by
-    ''' ID text. For example, with a prefix of length 9 only the first 9 characters of each ID are
-    ''' compared, and if the newest match ends in 0017 the result is 17.
+    ''' Returns the numeric value of the highest last four characters among the IDs that start
+    ''' with strNewID, or 0 when no ID has that prefix. For example, with a prefix of length 9 only
+    ''' the first 9 characters of each ID are compared, and if the highest match ends in 0017 the
+    ''' result is 17.
     ''' </summary>
     Public Shared Function GetMaxID(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, ByVal strNewID As String) As Integer
         Dim sqlCmd As New SqlCommand
@@ -621,7 +621,7 @@ Public Class Delivery
                                "FROM traDelivery " & vbCrLf & _
                                "WHERE " & vbCrLf & _
                                "   LEFT(ID,@Length)=@ID " & vbCrLf & _
-                               "ORDER BY CreatedDate DESC " & vbCrLf
+                               "ORDER BY RIGHT(ID, 4) DESC " & vbCrLf
                 ' The parameter size equals the prefix length, so the prefix is sent whole and
                 ' compared against exactly that many leading characters.
                 .Parameters.Add("@ID", SqlDbType.VarChar, strNewID.Length).Value = strNewID

@@ -216,9 +216,9 @@ Public Class EmployeeSchedule
    End Sub
 
    ''' <summary>
-   ''' Returns the numeric suffix of the most recently created header ID that starts with strNewID,
-   ''' or 0 when none matches. For example, strNewID "ABC" and a latest ID "ABC0007" give RIGHT(ID,
-   ''' 4) = "0007", which becomes 7.
+   ''' Returns the highest numeric suffix among the header IDs that start with strNewID, or 0 when
+   ''' none matches. For example, strNewID "ABC" and a highest ID "ABC0007" give RIGHT(ID, 4) =
+   ''' "0007", which becomes 7.
    ''' </summary>
    Public Shared Function GetMaxID(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, strNewID As String) As Integer
       Dim sqlCmd As New SqlCommand
@@ -230,15 +230,14 @@ Public Class EmployeeSchedule
             .Connection = sqlCon
             .Transaction = sqlTrans
             .CommandType = CommandType.Text
-            ' The latest row is picked by CreatedDate, not by ID. Rows created out of suffix order
-            ' therefore decide the result. A suffix that is not all digits makes the Integer
-            ' conversion throw.
+            ' The row with the highest suffix is picked. A suffix that is not all digits makes the
+            ' Integer conversion throw.
             .CommandText = "SELECT TOP 1 " & vbCrLf & _
                            "   ISNULL(RIGHT(ID, 4),'0000') AS ID " & vbCrLf & _
                            "FROM traEmployeeSchedule " & vbCrLf & _
                            "WHERE " & vbCrLf & _
                            "   LEFT(ID,@Length)=@ID " & vbCrLf & _
-                           "ORDER BY CreatedDate DESC " & vbCrLf
+                           "ORDER BY RIGHT(ID, 4) DESC " & vbCrLf
 
             ' The parameter is sized to the prefix, and LEFT uses the same length. The match is a
             ' pure prefix comparison, whatever follows the prefix.

@@ -823,7 +823,7 @@ Public Class Receive
     End Sub
 
     ''' <summary>
-    ''' Returns the numeric tail of the newest traReceive ID that starts with strNewID, or 0 when no
+    ''' Returns the numeric tail of the highest traReceive ID that starts with strNewID, or 0 when no
     ''' ID has that prefix. The prefix length is passed separately so LEFT compares exactly that
     ''' many characters.
     ''' </summary>
@@ -836,16 +836,14 @@ Public Class Receive
                 .Connection = sqlCon
                 .Transaction = sqlTrans
                 .CommandType = CommandType.Text
-                ' The row is chosen by CreatedDate, not by the ID itself, so the result is the
-                ' suffix of the most recently created record and not necessarily the highest
-                ' suffix. RIGHT(ID,4) assumes the sequence part is the last four characters.
-                ' Example: a newest ID ending in 0042 yields 42.
+                ' The row with the highest suffix is chosen. RIGHT(ID,4) assumes the sequence part
+                ' is the last four characters. Example: a highest ID ending in 0042 yields 42.
                 .CommandText = "SELECT TOP 1 " & vbCrLf & _
                                "   ISNULL(RIGHT(ID, 4),'0000') AS ID " & vbCrLf & _
                                "FROM traReceive " & vbCrLf & _
                                "WHERE " & vbCrLf & _
                                "   LEFT(ID,@Length)=@ID " & vbCrLf & _
-                               "ORDER BY CreatedDate DESC " & vbCrLf
+                               "ORDER BY RIGHT(ID, 4) DESC " & vbCrLf
                 ' The parameter is sized to the prefix length, so the value is sent whole and
                 ' compared against LEFT(ID,@Length) of the same width.
                 .Parameters.Add("@ID", SqlDbType.VarChar, strNewID.Length).Value = strNewID

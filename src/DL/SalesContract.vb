@@ -427,10 +427,9 @@ WHERE
                 .Transaction = sqlTrans
                 .CommandType = CommandType.Text
 
-                ' Takes the last four characters of the most recently created ID that starts with
-                ' strNewID. Example: "ABC-0007" gives 7. The order is by CreatedDate, not by ID,
-                ' so the running number follows insertion time. The conversion to Integer needs
-                ' those four characters to be digits. With no matching row HasRows is false and 0
+                ' Takes the highest last four characters among the IDs that start with strNewID.
+                ' Example: "ABC-0007" gives 7. The conversion to Integer needs those four
+                ' characters to be digits. With no matching row HasRows is false and 0
                 ' is returned. The ISNULL only covers a NULL ID.
                 .CommandText =
 "SELECT TOP 1 
@@ -438,7 +437,7 @@ WHERE
 FROM traSalesContract 
 WHERE 
    LEFT(ID,@Length)=@ID 
-ORDER BY CreatedDate DESC 
+ORDER BY RIGHT(ID, 4) DESC 
 "
                 .Parameters.Add("@ID", SqlDbType.VarChar, strNewID.Length).Value = strNewID
                 .Parameters.Add("@Length", SqlDbType.Int).Value = strNewID.Length

@@ -408,17 +408,16 @@ Public Class TemporaryDelivery
                 .Connection = sqlCon
                 .Transaction = sqlTrans
                 .CommandType = CommandType.Text
-                ' Reads the last four characters of the most recently created ID that starts with
-                ' strNewID and returns them as a number. An ID ending in 0042 gives 42. With no
-                ' matching row the reader has no rows and 0 is returned. CreatedDate decides which
-                ' row is read, not the ID value. CInt throws if those four characters are not
-                ' digits.
+                ' Reads the highest last four characters among the IDs that start with strNewID
+                ' and returns them as a number. An ID ending in 0042 gives 42. With no matching row
+                ' the reader has no rows and 0 is returned. CInt throws if those four characters
+                ' are not digits.
                 .CommandText = "SELECT TOP 1 " & vbCrLf &
                                "   ISNULL(RIGHT(ID, 4),'0000') AS ID " & vbCrLf &
                                "FROM traTemporaryDelivery " & vbCrLf &
                                "WHERE " & vbCrLf &
                                "   LEFT(ID,@Length)=@ID " & vbCrLf &
-                               "ORDER BY CreatedDate DESC " & vbCrLf
+                               "ORDER BY RIGHT(ID, 4) DESC " & vbCrLf
                 ' The parameter size equals the prefix length, and @Length cuts each stored ID to
                 ' that length, so only the prefix is compared.
                 .Parameters.Add("@ID", SqlDbType.VarChar, strNewID.Length).Value = strNewID

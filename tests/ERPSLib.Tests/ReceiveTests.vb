@@ -62,6 +62,11 @@ Public Class ReceiveTests
         Assert.Contains("sudah pernah dihapus", Assert.ThrowsAny(Of Exception)(Function() BL.Receive.SaveData(False, clsData)).Message)
         Assert.Equal({"PROSES TIMBANG BRUTTO", "PROSES TIMBANG TARRA", "SUBMIT", "APPROVE", "BATAL APPROVE", "BATAL SETUP POTONGAN", "HAPUS"},
                      BL.Receive.ListDataStatus(clsData.ID).Rows.Cast(Of DataRow)().Select(Function(dr) CStr(dr("Status"))))
+
+        Dim strPrefix As String = "RCV" & Format(dtmDay1.AddDays(-2), "yyyyMMdd") & "-SJ-01-"
+        db.Execute("INSERT INTO traReceive (ID, CreatedDate) VALUES ('" & strPrefix & "0009', '2000-01-01')" & vbCrLf &
+                   "INSERT INTO traReceive (ID) VALUES ('" & strPrefix & "0001')")
+        Assert.Equal(strPrefix & "0010", WeighedReceipt(dtmDay1.AddDays(-2)).ID)
     End Sub
 
     <Fact>
