@@ -27,11 +27,11 @@ Public Class CheckInOutMachine
                             vbTab & "A.CHECKTIME>=@DateFrom AND A.CHECKTIME<=@DateTo" & vbCrLf
 
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom.Date
-            ' dtmDateTo is not truncated, so callers pass it at midnight. For example, 5 Mar 00:00
+            ' dtmDateTo is cut to its day. For example, 5 Mar 10:00
             ' becomes 5 Mar 23:59:59, the last whole second of that day. Every @DateTo built this
             ' way in this class follows the same rule. Punches stamped in the fraction of a second
             ' after 23:59:59 fall outside the range.
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
         End With
         Return SQL.QueryDataTable(clsCommand, sqlTrans, 300)
     End Function
@@ -89,7 +89,7 @@ Public Class CheckInOutMachine
             .Parameters.Add("@CompanyID", SqlDbType.Int).Value = intCompanyID
             .Parameters.Add("@ProgramID", SqlDbType.Int).Value = intProgramID
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom.Date
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
         End With
         Return SQL.QueryDataTable(clsCommand, sqlTrans, 300)
     End Function
@@ -283,7 +283,7 @@ Public Class CheckInOutMachine
                             vbTab & "CheckTime>=@DateFrom AND CheckTime<=@DateTo " & vbCrLf
 
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom.Date
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
         End With
 
         Try
@@ -424,7 +424,7 @@ Public Class CheckInOutMachine
                                 "   AND IsCalculated=1 " & vbCrLf
 
                 .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom.Date
-                .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+                .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
             End With
             clsDataReader = SQL.ExecuteReader(sqlCon, clsCommand, 300)
             With clsDataReader
@@ -491,7 +491,7 @@ Public Class CheckInOutMachine
             ' dtmDateFrom is used as passed, not truncated with .Date as in ListData, so a time
             ' part moves the lower bound.
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
         End With
         Return SQL.QueryDataTable(clsCommand, sqlTrans, 300)
     End Function
@@ -603,7 +603,7 @@ Public Class CheckInOutMachine
             .Parameters.Add("@ProgramID", SqlDbType.Int).Value = intProgramID
             .Parameters.Add("@CompanyID", SqlDbType.Int).Value = intCompanyID
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
         End With
 
         Try

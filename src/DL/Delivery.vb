@@ -1525,15 +1525,14 @@ Public Class Delivery
             End If
             .Parameters.Add("@ProgramID", SqlDbType.Int).Value = intProgramID
             .Parameters.Add("@CompanyID", SqlDbType.Int).Value = intCompanyID
-            ' Both dates are used as given, not cut to whole days. The end bound adds 23:59:59 to
-            ' whatever time dtmDateTo carries: a value at 10:00 ends the range at 09:59:59 the
-            ' next day. A start value with a time part skips earlier check-ins on that day.
-            ' Callers pass midnight values to get whole days. The same applies to the other sync
-            ' methods below.
+            ' The start is used as given, not cut to a whole day: a start value with a time part
+            ' skips earlier check-ins on that day. The end is cut to its day, so a value at 10:00
+            ' ends the range at 23:59:59 that day. The same applies to the other sync methods
+            ' below.
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
-            ' The end bound adds 23:59:59 to any time already in dtmDateTo; see the note on
-            ' @DateFrom handling above.
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            ' The end bound is 23:59:59 of dtmDateTo's day; see the note on @DateFrom handling
+            ' above.
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
         End With
         Return SQL.QueryDataTable(sqlCmd, sqlTrans, 300)
     End Function
@@ -1795,7 +1794,7 @@ Public Class Delivery
             .Parameters.Add("@ProgramID", SqlDbType.Int).Value = intProgramID
             .Parameters.Add("@CompanyID", SqlDbType.Int).Value = intCompanyID
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
         End With
         Try
             SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
@@ -1880,7 +1879,7 @@ Public Class Delivery
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
             ' Dates are used as given, as in CollectDataForPost, so the status rows selected match
             ' the delivery rows for the same arguments.
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
         End With
         Return SQL.QueryDataTable(sqlCmd, sqlTrans, 300)
     End Function
@@ -1957,7 +1956,7 @@ Public Class Delivery
             .Parameters.Add("@ProgramID", SqlDbType.Int).Value = intProgramID
             .Parameters.Add("@CompanyID", SqlDbType.Int).Value = intCompanyID
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
             .Parameters.Add("@Value", SqlDbType.Bit).Value = bolValue
         End With
         Try
@@ -1992,7 +1991,7 @@ Public Class Delivery
             .Parameters.Add("@ProgramID", SqlDbType.Int).Value = intProgramID
             .Parameters.Add("@CompanyID", SqlDbType.Int).Value = intCompanyID
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
             .Parameters.Add("@Value", SqlDbType.Bit).Value = bolValue
         End With
         Try

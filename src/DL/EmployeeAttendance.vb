@@ -198,10 +198,9 @@ WHERE
             .Parameters.Add("@ProgramID", SqlDbType.Int).Value = intProgramID
             .Parameters.Add("@CompanyID", SqlDbType.Int).Value = intCompanyID
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
-            ' A midnight dtmDateTo becomes 23:59:59 of that day, which makes the whole day
-            ' inclusive. The time part is not cleared first, so dtmDateTo is expected to carry no
-            ' time of day.
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            ' dtmDateTo becomes 23:59:59 of its day, whatever time it carries, which makes the
+            ' whole day inclusive.
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
         End With
         Return SQL.QueryDataTable(sqlCmd, sqlTrans, 300)
     End Function
@@ -295,9 +294,8 @@ WHERE
             .Parameters.Add("@ProgramID", SqlDbType.Int).Value = intProgramID
             .Parameters.Add("@CompanyID", SqlDbType.Int).Value = intCompanyID
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
-            ' The end of the range is extended to 23:59:59 as in CollectDataForPost, with the same
-            ' expectation that dtmDateTo has no time part.
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            ' The end of the range is extended to 23:59:59 of its day as in CollectDataForPost.
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
         End With
         Try
             SQL.ExecuteNonQuery(sqlCmd, sqlTrans)

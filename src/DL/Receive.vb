@@ -65,10 +65,9 @@ Public Class Receive
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
 
 
-            ' The upper bound adds 23:59:59 to whatever DateTo holds, so callers pass a date at
-            ' midnight to cover that whole day. A DateTo carrying 08:00 would instead reach
-            ' 07:59:59 on the following day.
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            ' The upper bound is 23:59:59 of DateTo's day, so a DateTo carrying 08:00 still covers
+            ' that whole day and no more.
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
 
             ' @StatusID is added even when the filter line was not appended. An unreferenced
             ' parameter is simply ignored by the server.
@@ -135,7 +134,7 @@ Public Class Receive
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
 
 
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
             .Parameters.Add("@BPID", SqlDbType.Int).Value = intBPID
             .Parameters.Add("@ItemID", SqlDbType.Int).Value = intItemID
         End With
@@ -197,7 +196,7 @@ Public Class Receive
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
 
 
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
             .Parameters.Add("@BPID", SqlDbType.Int).Value = intBPID
             .Parameters.Add("@ItemID", SqlDbType.Int).Value = intItemID
         End With
@@ -329,7 +328,7 @@ Public Class Receive
             .Parameters.Add("@ProgramID", SqlDbType.Int).Value = intProgramID
             .Parameters.Add("@CompanyID", SqlDbType.Int).Value = intCompanyID
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
         End With
         Return SQL.QueryDataTable(sqlCmd, sqlTrans, 300)
     End Function
@@ -1755,7 +1754,7 @@ Public Class Receive
             .Parameters.Add("@ProgramID", SqlDbType.Int).Value = intProgramID
             .Parameters.Add("@CompanyID", SqlDbType.Int).Value = intCompanyID
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
         End With
         Return SQL.QueryDataTable(sqlCmd, sqlTrans, 300)
     End Function
@@ -2010,7 +2009,7 @@ Public Class Receive
             .Parameters.Add("@ProgramID", SqlDbType.Int).Value = intProgramID
             .Parameters.Add("@CompanyID", SqlDbType.Int).Value = intCompanyID
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
         End With
         Try
             SQL.ExecuteNonQuery(sqlCmd, sqlTrans)
@@ -2087,7 +2086,7 @@ Public Class Receive
             .Parameters.Add("@ProgramID", SqlDbType.Int).Value = intProgramID
             .Parameters.Add("@CompanyID", SqlDbType.Int).Value = intCompanyID
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
         End With
         Return SQL.QueryDataTable(sqlCmd, sqlTrans, 300)
     End Function
@@ -2163,7 +2162,7 @@ Public Class Receive
             .Parameters.Add("@ProgramID", SqlDbType.Int).Value = intProgramID
             .Parameters.Add("@CompanyID", SqlDbType.Int).Value = intCompanyID
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
             .Parameters.Add("@Value", SqlDbType.Bit).Value = bolValue
         End With
 
@@ -2193,7 +2192,7 @@ Public Class Receive
             .Parameters.Add("@ProgramID", SqlDbType.Int).Value = intProgramID
             .Parameters.Add("@CompanyID", SqlDbType.Int).Value = intCompanyID
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
             .Parameters.Add("@Value", SqlDbType.Bit).Value = bolValue
         End With
 

@@ -62,10 +62,9 @@ Public Class TemporaryDelivery
             .Parameters.Add("@CompanyID", SqlDbType.Int).Value = intCompanyID
             .Parameters.Add("@DateFrom", SqlDbType.DateTime).Value = dtmDateFrom
             ' The end of the range is pushed to 23:59:59 of dtmDateTo so check-ins made during
-            ' that last day are included. A DateTo at midnight becomes 23:59:59 of the same day.
-            ' If dtmDateTo already carries a time, the hours are added on top of it, so callers
-            ' should pass a date with no time part.
-            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.AddHours(23).AddMinutes(59).AddSeconds(59)
+            ' that last day are included. Any time on dtmDateTo is dropped first, so it becomes
+            ' 23:59:59 of the same day.
+            .Parameters.Add("@DateTo", SqlDbType.DateTime).Value = dtmDateTo.Date.AddHours(23).AddMinutes(59).AddSeconds(59)
             .Parameters.Add("@StatusID", SqlDbType.Int).Value = intStatusID
         End With
         Return SQL.QueryDataTable(sqlCmd, sqlTrans, 300)
