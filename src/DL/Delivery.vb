@@ -610,7 +610,7 @@ Public Class Delivery
     Public Shared Function GetMaxID(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, ByVal strNewID As String) As Integer
         Dim sqlCmd As New SqlCommand
         Dim sqlDtr As SqlDataReader = Nothing
-        Dim strResult As Integer = 0
+        Dim intResult As Integer = 0
         Try
             With sqlCmd
                 .Connection = sqlCon
@@ -634,7 +634,7 @@ Public Class Delivery
                     ' Only four characters are read. A running number past 9999 reads back as its
                     ' last four digits, so 10000 reads as 0. A tail that is not all digits makes
                     ' CInt throw InvalidCastException.
-                    strResult = CInt(sqlDtr("ID"))
+                    intResult = CInt(sqlDtr("ID"))
                 End If
             End With
         Catch ex As Exception
@@ -644,7 +644,7 @@ Public Class Delivery
                 sqlDtr.Close()
             End If
         End Try
-        Return strResult
+        Return intResult
     End Function
 
     ''' <summary>
@@ -692,7 +692,7 @@ Public Class Delivery
     Public Shared Function GetStatusID(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, ByVal strID As String) As Integer
         Dim sqlCmd As New SqlCommand
         Dim sqlDtr As SqlDataReader = Nothing
-        Dim strResult As Integer = 0
+        Dim intResult As Integer = 0
         Try
             With sqlCmd
                 .Connection = sqlCon
@@ -709,7 +709,7 @@ Public Class Delivery
             With sqlDtr
                 If .HasRows Then
                     .Read()
-                    strResult = CInt(sqlDtr("StatusID"))
+                    intResult = CInt(sqlDtr("StatusID"))
                 End If
             End With
         Catch ex As Exception
@@ -719,7 +719,7 @@ Public Class Delivery
                 sqlDtr.Close()
             End If
         End Try
-        Return strResult
+        Return intResult
     End Function
 
     ''' <summary>
@@ -1367,7 +1367,7 @@ Public Class Delivery
     Public Shared Function GetMaxIDStatus(ByRef sqlCon As SqlConnection, ByRef sqlTrans As SqlTransaction, ByVal strDeliveryID As String) As Integer
         Dim sqlCmd As New SqlCommand
         Dim sqlDtr As SqlDataReader = Nothing
-        Dim strResult As Integer = 0
+        Dim intResult As Integer = 0
         Try
             With sqlCmd
                 .Connection = sqlCon
@@ -1384,7 +1384,7 @@ Public Class Delivery
             With sqlDtr
                 If .HasRows Then
                     .Read()
-                    strResult = CInt(sqlDtr("ID"))
+                    intResult = CInt(sqlDtr("ID"))
                 End If
             End With
         Catch ex As Exception
@@ -1394,7 +1394,7 @@ Public Class Delivery
                 sqlDtr.Close()
             End If
         End Try
-        Return strResult
+        Return intResult
     End Function
 
     ''' <summary>
