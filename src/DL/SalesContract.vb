@@ -1563,7 +1563,7 @@ WHERE
     Public Shared Function IsEditHO(ByRef sqlCon As SqlClient.SqlConnection, ByRef sqlTrans As SqlClient.SqlTransaction, strID As String) As Boolean
         Dim sqlComm As New SqlClient.SqlCommand
         Dim sqlRead As SqlClient.SqlDataReader = Nothing
-        Dim bolIsAlreadyDelivery As Boolean = False
+        Dim bolIsEditHO As Boolean = False
 
         Try
             With sqlComm
@@ -1587,7 +1587,7 @@ WHERE
             With sqlRead
                 If .HasRows Then
                     .Read()
-                    bolIsAlreadyDelivery = True
+                    bolIsEditHO = True
                 End If
             End With
 
@@ -1597,7 +1597,7 @@ WHERE
             If sqlRead IsNot Nothing Then sqlRead.Close()
         End Try
 
-        Return bolIsAlreadyDelivery
+        Return bolIsEditHO
     End Function
 
     Public Shared Function CollectDataDetailForPost(ByRef sqlCon As SqlClient.SqlConnection, ByRef sqlTrans As SqlClient.SqlTransaction, intProgramID As Integer, intCompanyID As Integer, dtmDateFrom As Date, dtmDateTo As Date, enumSyncType As VO.PostData.SyncType) As DataTable
