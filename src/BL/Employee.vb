@@ -94,13 +94,8 @@ Public Class Employee
                 sqlTrans = sqlCon.BeginTransaction
                 Try
                     If bolNew Then
-                        ' On the local pass the ID is generated again from the local database's
-                        ' own counter. It overwrites clsData.ID and StaffID, so when the servers
-                        ' differ the returned ID is the local one. UserIDAttendanceMachine is not
-                        ' regenerated; the value taken on head office is reused.
-                        clsData.ID = GetNewID(sqlCon, sqlTrans)
-                        clsData.StaffID = clsData.ID
-
+                        ' The local pass keeps the ID, StaffID and UserIDAttendanceMachine taken
+                        ' on head office, so both servers hold the employee under the same ID.
                         If DL.Employee.DataExists(sqlCon, sqlTrans, clsData.ID) Then Err.Raise(515, , "ID sudah ada sebelumnya")
                     End If
 

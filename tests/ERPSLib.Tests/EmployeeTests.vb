@@ -20,6 +20,7 @@ Public Class EmployeeTests
 
     <Fact>
     Public Sub Employee_IsSavedAtBothServers_SetUp_AndDeletedOnce()
+        fx.Location.Execute("INSERT INTO mstEmployee (ID, FullName) VALUES ('" & Format(Now, "yyMMdd") & "500', 'LAMA')")
         Dim clsData As VO.Employee = HeadOfficeAndLocation.NewEmployee("BUDI")
         Dim strID As String = BL.Employee.SaveData(True, clsData)
         Assert.StartsWith(Format(Now, "yyMMdd"), strID)
